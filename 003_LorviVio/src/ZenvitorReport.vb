@@ -95,7 +95,7 @@ Public Class ZenvitorReport
 			End If
 
 
-			Dim url As String = "http://reports.example/ProductInstall_V2.php"
+			Dim url As String = My.Settings.ReportUrl
 
 			Dim postData As String
 

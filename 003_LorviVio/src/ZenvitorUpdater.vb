@@ -74,7 +74,7 @@ Public Class ZenvitorUpdater
             IsRegistered = Registered
 
             AddHandler AutoUpdater.CheckForUpdateEvent, AddressOf AutoUpdater_CheckForUpdateEvent
-            AutoUpdater.Ico = _appLogo
+            AutoUpdater.Icon = _appLogo
             AutoUpdater.AppCastURL = UpdateUrl
 
             With _pushContentWebbrowser
@@ -470,6 +470,7 @@ Public Class ZenvitorUpdater
         Try
             ' Replaced even when a check is already running.
             _delegateControl = delegateControl
+            AutoUpdater.OwnerWindow = delegateControl
 
             If Not AutoUpdater.IsChecking Then
                 AutoUpdater.IsAutoCheck = isAutoCheck

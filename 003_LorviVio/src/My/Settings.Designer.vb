@@ -43,6 +43,14 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://reports.example/ProductInstall_V2.php")>  _
+        Public ReadOnly Property ReportUrl() As String
+            Get
+                Return CType(Me("ReportUrl"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
