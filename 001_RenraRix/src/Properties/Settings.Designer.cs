@@ -12,5 +12,19 @@ namespace RenraRix.Properties
         {
             get { return defaultInstance; }
         }
+
+        [ApplicationScopedSetting]
+        [DefaultSettingValue("http://support.vendor.example/update/renrarix.xml")]
+        public string UpdateUrl
+        {
+            get { return (string) this["UpdateUrl"]; }
+        }
+
+        [ApplicationScopedSetting]
+        [DefaultSettingValue("http://support.vendor.example/feedback.php")]
+        public string FeedbackUrl
+        {
+            get { return (string) this["FeedbackUrl"]; }
+        }
     }
 }

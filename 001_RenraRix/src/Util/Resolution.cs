@@ -1,6 +1,7 @@
-using RenraRix.Component.Newtonsoft.Json.Utilities;
+using Newtonsoft.Json.Utilities;
 using RenraRix.Component.X.Controls;
 using RenraRix.Util.NativeMethod;
+using RenraRix.Control.FormEx;
 using Zenvitor.Infrastructure.Utility;
 using System;
 using System.Drawing;

@@ -1,6 +1,6 @@
 using System;
 using System.Runtime.CompilerServices;
-using RenraRix.Component.Newtonsoft.Json.Linq;
+using Newtonsoft.Json.Linq;
 using RenraRix.Data.Manager;
 using RenraRix.Util.Extension;
 using Feedback = Zenvitor.CommUtilities.Feedback;

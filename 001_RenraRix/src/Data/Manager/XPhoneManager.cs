@@ -12,14 +12,13 @@ using System.Windows.Forms;
 using System.IO;
 using XPhoneLib;
 using XLanguageLib;
-using XWExportLib;
 using Zenvitor.CommUtilities;
 using RenraRix.Component.X;
 using RenraRix.Component.X.Controls;
-using RenraRix.Component.Newtonsoft.Json.Linq;
-using RenraRix.Component.EPPlus;
+using Newtonsoft.Json.Linq;
 using RenraRix.Control;
 using RenraRix.Control.FormEx;
+using Passport = Zenvitor.CommUtilities.Passport;
 using RenraRix.Data.Interface;
 using RenraRix.Language;
 using RenraRix.Util;
@@ -38,7 +37,7 @@ namespace RenraRix.Data.Manager
         public readonly IXPhoneMonitor XPhoneMonitor;
         private readonly IXPhoneAutoNotify _xPhoneAutoNotify = new XPhoneNotifyAuto();
         private readonly IXPhoneMonitorEvent _xPhoneMonitorNotify = new XPhoneNotifyMonitor();
-        private static readonly License.ILicenseCompare XPhoneXWCompare = new XPhoneXWCompare();
+        private static readonly License.ILicenseCompare XPhoneXWCompare = new XPhoneXWCompareSN();
         private readonly IProgressCallback _xPhoneProgressNotifier = new XPhoneNotifierProgress();
         private readonly IGetInfoListCallback _xPhoneInfoNotifier = new XPhoneNotifierInfo();
         /// <summary>

@@ -1,8 +1,8 @@
 using Zenvitor.Infrastructure.Extension;
-using RenraRix.Component.Newtonsoft.Json;
-using RenraRix.Component.Newtonsoft.Json.Linq;
-using RenraRix.Component.Newtonsoft.Json.Converters;
-using RenraRix.Component.Newtonsoft.Json.Serialization;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using Newtonsoft.Json.Converters;
+using Newtonsoft.Json.Serialization;
 using System;
 using System.Linq;
 using System.ComponentModel;

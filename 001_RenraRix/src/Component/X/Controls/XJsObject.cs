@@ -7,10 +7,12 @@ using Zenvitor.CommUtilities;
 using Zenvitor.CommUtilities.Passport;
 using Zenvitor.Infrastructure;
 using Zenvitor.Infrastructure.Extension;
-using RenraRix.Component.Newtonsoft.Json.Linq;
+using Newtonsoft.Json.Linq;
 using RenraRix.Util;
 using RenraRix.Util.Extension;
 using RenraRix.Util.NativeMethod;
+using RenraRix.Control;
+using RenraRix.Control.FormEx;
 using CefSharp;
 
 namespace RenraRix.Component.X.Controls

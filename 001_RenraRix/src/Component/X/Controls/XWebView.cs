@@ -5,6 +5,7 @@ using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Zenvitor.Infrastructure.Extension;
 using RenraRix.Util.NativeMethod;
+using RenraRix.Control.FormEx;
 using CefSharp;
 using CefSharp.WinForms;
 using Form = System.Windows.Forms.Form;
