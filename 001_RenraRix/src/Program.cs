@@ -4,6 +4,7 @@ using RenraRix.Component.X;
 using RenraRix.Control;
 using RenraRix.Data.ConfigFile;
 using RenraRix.Data.Manager;
+using Zenvitor.Infrastructure.Utility;
 
 namespace RenraRix
 {
@@ -18,6 +19,7 @@ namespace RenraRix
         /// </summary>
         public static void Start()
         {
+            Application.ThreadException += (sender, args) => Log.E(args.Exception);
             AppSettings = new XSettings();
             AppSettings.Load();
             MainForm = new FormMain();

@@ -18,17 +18,15 @@ namespace RenraRix.Data.ConfigFile
         [ConfigurationIgnore]
         public Dictionary<string, long> DriveFreeSpace
         {
-            // Queries WMI on every read, so the result is a fresh snapshot keyed by drive ID with
-            // free space in bytes; cache it if you read it often.
+            // Queries the drives on every read, so the result is a fresh snapshot keyed by drive ID
+            // with free space in bytes; cache it if you read it often.
             get
             {
                 var dict = new Dictionary<string, long>();
-                var diskClass = new ManagementClass("Win32_LogicalDisk");
-                foreach (var disk in diskClass.GetInstances())
+                foreach (var disk in DriveInfo.GetDrives())
                 {
-                    // Drives that report no free space, such as an empty optical drive, give a
-                    // null value, which Convert turns into 0.
-                    dict[Convert.ToString(disk["DeviceID"])] = Convert.ToInt64(disk["FreeSpace"]);
+                    // Drives that report no free space, such as an empty optical drive, give 0.
+                    dict[disk.Name.TrimEnd('\\')] = disk.IsReady ? disk.AvailableFreeSpace : 0;
                 }
                 return dict;
             }

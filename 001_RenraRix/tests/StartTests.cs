@@ -1,0 +1,172 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Threading;
+using System.Windows.Forms;
+using Newtonsoft.Json.Linq;
+using RenraRix.Component.X;
+using RenraRix.Data.ConfigFile;
+using Xunit;
+
+namespace RenraRix.Tests
+{
+    /// <summary>
+    /// The program's start, window commands, updates, settings, language, licence, report,
+    /// feedback, sign-in and the other GetParam keys.
+    /// </summary>
+    public class StartTests
+    {
+        [Fact]
+        public void StartLoadsSettingsShowsThePageAndReports()
+        {
+            App.Ensure();
+            Assert.True(File.Exists(Global.SettingsFile));
+            Assert.Contains("Language=English", File.ReadAllText(Global.SettingsFile));
+            Assert.True(Directory.Exists(Program.AppSettings.BackupDir));
+            Assert.Contains("WebBoundData", Program.MainForm.XWebView.Html);
+            Assert.True(App.OnUi(() => Program.MainForm.Visible));
+            string report = Encoding.UTF8.GetString(Convert.FromBase64String(Encoding.UTF8.GetString(Convert.FromBase64String(App.Server.WaitForPost("/report").Substring("content=".Length)))));
+            Assert.Equal(15, report.Split('&').Length);
+        }
+
+        [Fact]
+        public void WindowCommandsChangeTheWindow()
+        {
+            App.Send("SetFormCaption", new { Caption = "Phones" });
+            App.Send("SetFormRect", new { Left = 10, Top = 20, Width = 900, Height = 600 });
+            App.Send("HitTest", 2);
+            App.Send("MainFormRestorePadding", new { });
+            App.Send("SetFormState", new { State = 1 });
+            Thread.Sleep(500);
+            Assert.Equal("Phones", App.OnUi(() => Program.MainForm.Text));
+            Assert.Equal(FormWindowState.Minimized, App.OnUi(() => Program.MainForm.WindowState));
+            App.Send("MainFormMin", new { IsRestore = true });
+            Thread.Sleep(500);
+            Assert.Equal(new System.Drawing.Size(900, 600), App.OnUi(() => Program.MainForm.Size));
+            Assert.Equal(Program.MainForm.EdgeThickness, App.OnUi(() => Program.MainForm.Padding));
+        }
+
+        [Fact]
+        public void ACallWithoutKeyGoesToThePhoneManager()
+        {
+            App.Send("ReloadWebkit", new { });
+            App.Page.Wait(l => l == "location.reload(true)");
+            Program.MainForm.XWebView.Call("PowerSuperCall not json");
+            App.Page.Wait(l => l.StartsWith("not json(") && l.Contains("非json"));
+            Program.MainForm.XWebView.Call("PowerSuperCall {\"Value\":1}");
+            App.Page.Wait(l => l.Contains("无Key"));
+        }
+
+        [Fact]
+        public void CheckUpdatesShowsTheNewVersionAndThenTheLatestVersionMessage()
+        {
+            App.Server.Files["/update.xml"] = "<item><version>9.1</version><url>http://127.0.0.1:18766/setup.zip</url><changelog>Notes</changelog><push height=\"80\"><en>&lt;p&gt;News&lt;/p&gt;</en></push></item>";
+            App.Send("CheckUpdates", new { });
+            var update = App.WaitForForm(f => f.GetType().Name == "frmUpdate");
+            Assert.Contains("9.1", App.OnUi(() => string.Join("|", update.Controls.Cast<System.Windows.Forms.Control>().Select(c => c.Text))));
+            App.Close(update);
+            Assert.Contains("News", File.ReadAllText(Path.Combine(Global.AppdataDir, "push.html")));
+
+            App.Server.Files["/update.xml"] = "<item><version>2.4.4</version></item>";
+            App.Send("CheckUpdates", new { });
+            var latest = App.WaitForForm(f => f.Controls.Cast<System.Windows.Forms.Control>().Any(c => c.Text.Contains("latest version")));
+            App.Close(latest);
+        }
+
+        [Fact]
+        public void SettingsAreReadAndSetWithTheFolderMove()
+        {
+            var settings = JToken.Parse(App.Param("GetSettings"));
+            Assert.Equal("pro", (string)settings["AppType"]);
+            Assert.Null(settings["FileName"]);
+            Directory.CreateDirectory(Program.AppSettings.ExportDir);
+            File.WriteAllText(Path.Combine(Program.AppSettings.ExportDir, "kept.txt"), "x");
+            string moved = Path.Combine(App.Root, "Export2");
+            Assert.True((bool)App.Call("UtilSetSettings", new { Key = "ExportDir", Value = moved, IsMove = true })["Value"]);
+            Assert.Equal(moved, Program.AppSettings.ExportDir);
+            Assert.Contains("ExportDir=" + moved, File.ReadAllText(Global.SettingsFile));
+            for (int i = 0; i < 50 && !File.Exists(Path.Combine(moved, "kept.txt")); i++)
+            {
+                Thread.Sleep(100);
+            }
+            Assert.True(File.Exists(Path.Combine(moved, "kept.txt")));
+        }
+
+        [Fact]
+        public void LanguagesAreListedAndSwitched()
+        {
+            var all = JToken.Parse(App.Param("GetAllLanguage"))["languages"];
+            Assert.Contains(all, l => (string)l["code"] == "French" && (string)l["name"] == "Français");
+            Program.MainForm.XWebView.Call("GetParam {\"Key\":\"SetCurLanguage\",\"Value\":{\"Language\":\"French\"}}");
+            Assert.Equal("French", (string)JToken.Parse(App.Param("GetCurLanguage"))["language"]);
+            Assert.Equal("Commentaires", Program.MainForm.XWebView.Call("GetLanguage langFeedback false"));
+            Assert.Equal("Forum", Program.MainForm.XWebView.Call("GetLanguage langForum false"));
+            Assert.Equal("NoSuchText", Program.MainForm.XWebView.Call("GetLanguage NoSuchText false"));
+            Thread.Sleep(300);
+            Assert.Equal("French", Program.AppSettings.Language);
+            Program.MainForm.XWebView.Call("GetParam {\"Key\":\"SetCurLanguage\",\"Value\":{\"Language\":\"English\"}}");
+            Assert.Equal("English", (string)JToken.Parse(App.Param("GetCurLanguage"))["language"]);
+        }
+
+        [Fact]
+        public void TheLicenceRefusesEveryCodeAndTheTrialStays()
+        {
+            Assert.Equal("0", App.Param("GetRegisterState"));
+            Assert.Equal("3", App.Param("GetTrialLeftDays"));
+            Assert.Equal(0, (int)App.Call("Register", new { Email = "a@b.c", Code = "AAAA-BBBB" })["Value"]["status"]);
+            Assert.Equal("0", App.Param("GetRegisterState"));
+            Assert.Equal(Environment.UserName, App.Param("GetRegisterEmail"));
+            Assert.Equal(1, (int)App.Call("RegisterClearInfo", new { })["Value"]["status"]);
+        }
+
+        [Fact]
+        public void FeedbackIsPostedWithItsLogs()
+        {
+            File.WriteAllText(Zenvitor.CommUtilities.Config.CommUtilitiesLogFile, "log line");
+            var answer = XDataReport.ReportFeedback("{\"notes\":\"It works\",\"contact\":\"me@example.org\",\"page\":\"contacts\"}", true);
+            Assert.Equal(1, (int)((JToken)answer)["status"]);
+            string post = App.Server.WaitForPost("/feedback");
+            Assert.Contains("It works", post);
+            Assert.Contains("me@example.org", post);
+            Assert.Contains("param_page", post);
+            Assert.Contains("log line", post);
+
+            App.Send("ShowFeedback", new { });
+            var form = App.WaitForForm(f => f.Text == "Feedback");
+            App.OnUi(() =>
+            {
+                form.Controls["Description"].Text = "From the window";
+                ((Button)form.Controls["Send"]).PerformClick();
+                return true;
+            });
+            Assert.Contains("From the window", App.Server.WaitForPost("/feedback"));
+            App.Close(form);
+        }
+
+        [Fact]
+        public void SignInWindowsAreTheStandIn()
+        {
+            App.Send("ShowAccountCenter", new { });
+            App.Send("ShowPassportTrialReminder", new { });
+            Thread.Sleep(500);
+            Assert.Equal("Trial: 3 day(s) left.", Zenvitor.CommUtilities.Passport.Passport.Instance.LastShown);
+        }
+
+        [Fact]
+        public void AssociationAndInfoParams()
+        {
+            Assert.Equal("False", App.Param("CheckAssociation"));
+            App.Param("SetAssociation");
+            Assert.Equal("True", App.Param("CheckAssociation"));
+            Assert.Equal("http://www.vendor.example/support/support.html", (string)JToken.Parse(App.Param("GetUrlInfo"))["Support"]);
+            var appInfo = JToken.Parse(App.Param("GetAppInfo"));
+            Assert.Equal(Environment.UserName, (string)appInfo["UserName"]);
+            Assert.Null(appInfo["LicenseSaveLocation"]);
+            Assert.Equal("0", App.Param("GetIsOnlineVersion"));
+            Assert.Equal("False", App.Param("ExistsIOSRecorder"));
+            Assert.Equal(string.Empty, App.Param("NoSuchKey"));
+            Assert.StartsWith("data:image/png;base64,", App.Param("UtilGetIcon", new { Path = Global.SettingsFile }));
+        }
+    }
+}
