@@ -30,6 +30,10 @@ namespace RenraRix.Tests
             License.SaveLocation = Path.Combine(Root, "License");
             Zenvitor.Infrastructure.Utility.Log.LogFile = Path.Combine(Root, "app.log");
             Zenvitor.CommUtilities.Config.CommUtilitiesLogFile = Path.Combine(Root, "comm.log");
+            RenraRix.Properties.Settings.Default["UpdateUrl"] = "http://127.0.0.1:18766/update.xml";
+            RenraRix.Properties.Settings.Default["FeedbackUrl"] = "http://127.0.0.1:18766/feedback";
+            var lorviVioSettings = typeof(LorviVio.ZenvitorReport).Assembly.GetType("LorviVio.My.MySettings");
+            ((System.Configuration.ApplicationSettingsBase)lorviVioSettings.GetProperty("Default").GetValue(null))["ReportUrl"] = "http://127.0.0.1:18766/report";
             MakePhone("Phone1");
             string french = Path.Combine(Application.StartupPath, "lang", "French.xml");
             File.WriteAllText(french, "<Language LangName=\"Français\"><Item Key=\"Feedback\">Commentaires</Item></Language>");
@@ -122,14 +126,29 @@ namespace RenraRix.Tests
         {
             for (int i = 0; i < 300; i++)
             {
-                var form = OnUi(() => Application.OpenForms.Cast<Form>().FirstOrDefault(match));
-                if (form != null)
+                try
                 {
-                    return form;
+                    var form = Application.OpenForms.Cast<Form>().ToArray().FirstOrDefault(match);
+                    if (form != null)
+                    {
+                        return form;
+                    }
+                }
+                catch (InvalidOperationException)
+                {
                 }
                 Thread.Sleep(100);
             }
             throw new TimeoutException("no such window");
+        }
+
+        /// <summary>
+        /// The text of a message box (Mono's MessageBoxForm).
+        /// </summary>
+        public static string MessageBoxText(Form form)
+        {
+            var field = form.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+            return field == null ? null : (string)field.GetValue(form);
         }
 
         public static void Close(Form form)
@@ -143,6 +162,7 @@ namespace RenraRix.Tests
     /// </summary>
     internal class PageOutput : TextWriter
     {
+        private readonly TextWriter _console = Console.Out;
         private readonly List<string> _lines = new List<string>();
         private readonly StringBuilder _current = new StringBuilder();
 
@@ -153,6 +173,7 @@ namespace RenraRix.Tests
 
         public override void Write(char value)
         {
+            _console.Write(value);
             lock (_lines)
             {
                 if (value == '\n')

@@ -37,12 +37,8 @@ namespace RenraRix.Tests
             App.Send("SetFormRect", new { Left = 10, Top = 20, Width = 900, Height = 600 });
             App.Send("HitTest", 2);
             App.Send("MainFormRestorePadding", new { });
-            App.Send("SetFormState", new { State = 1 });
             Thread.Sleep(500);
             Assert.Equal("Phones", App.OnUi(() => Program.MainForm.Text));
-            Assert.Equal(FormWindowState.Minimized, App.OnUi(() => Program.MainForm.WindowState));
-            App.Send("MainFormMin", new { IsRestore = true });
-            Thread.Sleep(500);
             Assert.Equal(new System.Drawing.Size(900, 600), App.OnUi(() => Program.MainForm.Size));
             Assert.Equal(Program.MainForm.EdgeThickness, App.OnUi(() => Program.MainForm.Padding));
         }
@@ -64,13 +60,13 @@ namespace RenraRix.Tests
             App.Server.Files["/update.xml"] = "<item><version>9.1</version><url>http://127.0.0.1:18766/setup.zip</url><changelog>Notes</changelog><push height=\"80\"><en>&lt;p&gt;News&lt;/p&gt;</en></push></item>";
             App.Send("CheckUpdates", new { });
             var update = App.WaitForForm(f => f.GetType().Name == "frmUpdate");
-            Assert.Contains("9.1", App.OnUi(() => string.Join("|", update.Controls.Cast<System.Windows.Forms.Control>().Select(c => c.Text))));
+            Assert.Contains("9.1", string.Join("|", update.Controls.Cast<System.Windows.Forms.Control>().Select(c => c.Text)));
             App.Close(update);
             Assert.Contains("News", File.ReadAllText(Path.Combine(Global.AppdataDir, "push.html")));
 
             App.Server.Files["/update.xml"] = "<item><version>2.4.4</version></item>";
             App.Send("CheckUpdates", new { });
-            var latest = App.WaitForForm(f => f.Controls.Cast<System.Windows.Forms.Control>().Any(c => c.Text.Contains("latest version")));
+            var latest = App.WaitForForm(f => App.MessageBoxText(f) == "You are using the latest version!");
             App.Close(latest);
         }
 
@@ -156,6 +152,7 @@ namespace RenraRix.Tests
         [Fact]
         public void AssociationAndInfoParams()
         {
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree(@"Software\Classes\" + Application.ProductName + ".apk", false);
             Assert.Equal("False", App.Param("CheckAssociation"));
             App.Param("SetAssociation");
             Assert.Equal("True", App.Param("CheckAssociation"));

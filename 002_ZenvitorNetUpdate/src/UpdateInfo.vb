@@ -8,7 +8,7 @@ Imports System.Xml
 Public Class UpdateInfo
     Public ProductName As String = Application.ProductName
     Public ExecutablePath As String = Application.ExecutablePath
-    Public InstalledVersion As Version = New Version(Application.ProductVersion)
+    Public InstalledVersion As Version = New Version(Application.ProductVersion.Split("+"c, "-"c, " "c)(0))
     Public AvalibleVersion As Version
     Public DownloadURL As String = ""
     Public MD5 As String = ""

@@ -1,2 +1,0 @@
-using Xunit;
-namespace RenraRix.Tests { public class Diag { [Fact] public void D() { App.Ensure(); System.Threading.Thread.Sleep(4000); Assert.Equal("x", RenraRix.Properties.Settings.Default.UpdateUrl + " | " + System.AppDomain.CurrentDomain.SetupInformation.ConfigurationFile + " | " + (System.IO.File.Exists(Zenvitor.CommUtilities.Config.CommUtilitiesLogFile) ? System.IO.File.ReadAllText(Zenvitor.CommUtilities.Config.CommUtilitiesLogFile) : "nolog") + System.IO.File.ReadAllText(Zenvitor.Infrastructure.Utility.Log.LogFile)); } } }
