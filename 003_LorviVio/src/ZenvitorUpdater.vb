@@ -71,6 +71,7 @@ Public Class ZenvitorUpdater
             _fileConfig = ConfigFile
             _currentLanguage = AppLanguage
             _pushContentWebbrowser = pushContentWebbrowser
+            _langLatestVerion = LangLatestVerion
             IsRegistered = Registered
 
             AddHandler AutoUpdater.CheckForUpdateEvent, AddressOf AutoUpdater_CheckForUpdateEvent
