@@ -7,7 +7,10 @@ dotnet build RenraRix.slnx -c Release -nologo -v q
 cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.* bin/
 cd bin
 status=0
+: > ../run-tests.log
 for tests in ZenvitorNetUpdate.Tests LorviVio.Tests RenraRix.Tests; do
-  xvfb-run -a mono xunit.console.exe "$tests.dll" -noshadow -noappdomain || status=1
+  xvfb-run -a mono xunit.console.exe "$tests.dll" -noshadow -noappdomain 2>&1 | tee -a ../run-tests.log || status=1
 done
+# One closing line for all three: the runner's totals added up.
+grep -E '^ +[A-Za-z.]+Tests +Total:' ../run-tests.log | tr -d ',' | awk '{t+=$3; f+=$7+$5} END {printf "%d passed, %d failed\n", t-f, f; exit (t == 0 || f > 0)}' || status=1
 exit $status
