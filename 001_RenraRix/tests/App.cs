@@ -100,6 +100,14 @@ namespace RenraRix.Tests
         }
 
         /// <summary>
+        /// The Value of the answer to the command.
+        /// </summary>
+        public static JToken Value(string key, object value)
+        {
+            return Call(key, value)["Value"];
+        }
+
+        /// <summary>
         /// The argument of the next call of the page function that is not a progress report.
         /// </summary>
         public static JToken Answer(string function)

@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using RenraRix.Data.ConfigFile;
 using Xunit;
+using static RenraRix.Tests.App;
 
 namespace RenraRix.Tests
 {
@@ -14,11 +15,6 @@ namespace RenraRix.Tests
     /// </summary>
     public class DeviceTests
     {
-        private static JToken Value(string key, object value)
-        {
-            return App.Call(key, value)["Value"];
-        }
-
         [Fact]
         public void APhoneFolderComingAndGoingReachesThePage()
         {

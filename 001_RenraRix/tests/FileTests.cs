@@ -2,6 +2,7 @@ using System.IO;
 using System.Linq;
 using Newtonsoft.Json.Linq;
 using Xunit;
+using static RenraRix.Tests.App;
 
 namespace RenraRix.Tests
 {
@@ -11,11 +12,6 @@ namespace RenraRix.Tests
     /// </summary>
     public class FileTests
     {
-        private static JToken Value(string key, object value)
-        {
-            return App.Call(key, value)["Value"];
-        }
-
         private static string[] Names(JToken files)
         {
             return files.Select(f => (string)f["ShowName"]).ToArray();

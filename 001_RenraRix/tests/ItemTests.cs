@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using Newtonsoft.Json.Linq;
 using Xunit;
+using static RenraRix.Tests.App;
 
 namespace RenraRix.Tests
 {
@@ -11,11 +12,6 @@ namespace RenraRix.Tests
     /// </summary>
     public class ItemTests
     {
-        private static JToken Value(string key, object value)
-        {
-            return App.Call(key, value)["Value"];
-        }
-
         private static string Export(string key)
         {
             string file = Path.Combine(App.Root, key + ".xml");

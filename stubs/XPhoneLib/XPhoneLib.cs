@@ -299,7 +299,7 @@ namespace XPhoneLib
                         : PhoneInvoke(op, request, out result);
                 }
                 string param = (string)request["Param"];
-                if ((op == "List" || op == "GetAlbum") && param != null && _infoList != null)
+                if (code == XPhone_ErrorCode.NoERROR_process && (op == "List" || op == "GetAlbum") && param != null && _infoList != null)
                 {
                     string xml = result;
                     ThreadPool.QueueUserWorkItem(s => _infoList.InfoList(param, code, xml));
