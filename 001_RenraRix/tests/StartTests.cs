@@ -41,6 +41,25 @@ namespace RenraRix.Tests
             Assert.Equal("Phones", App.OnUi(() => Program.MainForm.Text));
             Assert.Equal(new System.Drawing.Size(900, 600), App.OnUi(() => Program.MainForm.Size));
             Assert.Equal(Program.MainForm.EdgeThickness, App.OnUi(() => Program.MainForm.Padding));
+            App.Send("SetFormFullScreen", new { IsRestore = false });
+            Thread.Sleep(500);
+            Assert.Equal(FormBorderStyle.None, App.OnUi(() => Program.MainForm.FormBorderStyle));
+            App.Send("SetFormFullScreen", new { IsRestore = true });
+            Thread.Sleep(500);
+            Assert.Equal(FormBorderStyle.Sizable, App.OnUi(() => Program.MainForm.FormBorderStyle));
+            Assert.Equal(new System.Drawing.Size(900, 600), App.OnUi(() => Program.MainForm.Size));
+            App.Send("ShowTool", new { });
+            App.Page.Wait(l => l.StartsWith("// developer tools"));
+        }
+
+        [Fact]
+        public void FileDialogsAnswerWhatIsChosen()
+        {
+            App.Ensure();
+            new Thread(() => App.Close(App.WaitForForm(f => f.Modal))).Start();
+            Assert.Equal("[]", App.Param("UtilGetDialogOpenFiles", new { Filter = "Text|*.txt" }));
+            new Thread(() => App.Close(App.WaitForForm(f => f.Modal))).Start();
+            Assert.Equal(string.Empty, App.Param("UtilGetDialogSaveFile", new { FileName = "a.txt" }));
         }
 
         [Fact]

@@ -116,8 +116,9 @@ Public Class UpdaterTests
             TestHost.StartCheck(True, True)
             Assert.True(WaitResult().IsUpdateAvailable)
             Dim update As Form = TestHost.FindForm("frmUpdate")
-            update.Invoke(New Action(Sub() Updater.SkipAvalibleVersion()))
-            update.Invoke(New Action(AddressOf update.Close))
+            update.BeginInvoke(New Action(Sub() CType(update.Controls("buttonSkip"), Button).PerformClick()))
+            Dim confirm As Form = TestHost.FindForm("MessageBoxForm")
+            confirm.BeginInvoke(New Action(Sub() confirm.DialogResult = DialogResult.Yes))
             TestHost.WaitIdle()
             Assert.False(Updater.ReadUpdateInfo().IsUpdateAvailable)
         Finally
