@@ -78,8 +78,7 @@ namespace RenraRix.Tests
         {
             App.Server.Files["/update.xml"] = "<item><version>9.1</version><url>http://127.0.0.1:18766/setup.zip</url><changelog>Notes</changelog><push height=\"80\"><en>&lt;p&gt;News&lt;/p&gt;</en></push></item>";
             App.Send("CheckUpdates", new { });
-            var update = App.WaitForForm(f => f.GetType().Name == "frmUpdate");
-            Assert.Contains("9.1", string.Join("|", update.Controls.Cast<System.Windows.Forms.Control>().Select(c => c.Text)));
+            var update = App.WaitForForm(f => f.GetType().Name == "frmUpdate" && f.Controls.Cast<System.Windows.Forms.Control>().Any(c => c.Text.Contains("( V9.1 )")));
             App.Close(update);
             Assert.Contains("News", File.ReadAllText(Path.Combine(Global.AppdataDir, "push.html")));
 

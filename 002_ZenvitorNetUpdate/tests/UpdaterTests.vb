@@ -33,8 +33,12 @@ Public Class UpdaterTests
         TestHost.Files("/update.xml") = TestHost.UpdateFile("99.1")
         TestHost.StartCheck(False)
         Dim update As Form = TestHost.FindForm("frmUpdate")
-        Assert.NotNull(update)
-        Dim texts As String = String.Join("|", update.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+        Dim texts As String = ""
+        For i As Integer = 0 To 100
+            texts = String.Join("|", update.Controls.Cast(Of Control)().Select(Function(c) c.Text))
+            If texts.Contains("( V") Then Exit For
+            Thread.Sleep(100)
+        Next
         Assert.Contains("( V99.1 )", texts)
         Assert.Contains("You have version " & Utils.GetVer(New UpdateInfo().InstalledVersion) & " installed", texts)
         Dim xmlPath As String = Path.Combine(Path.GetTempPath(), Utils.GetProductHash() & ".xml")
