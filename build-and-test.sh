@@ -4,7 +4,8 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build RenraRix.slnx -c Release -nologo -v q
-cp ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.* bin/
+packages=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')
+cp "$packages"/xunit.runner.console/2.9.3/tools/net48/xunit.* bin/
 cd bin
 status=0
 : > ../run-tests.log

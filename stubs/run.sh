@@ -6,7 +6,8 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 port=${PORT:-8765}
 mkdir -p run
-sed -i -e "s#http://support.vendor.example/#http://127.0.0.1:$port/#g" -e "s#http://reports.example/#http://127.0.0.1:$port/#g" bin/RenraRix.exe.config
+sed -i -e "s#http://support.vendor.example/#http://127.0.0.1:$port/#g" -e "s#http://reports.example/#http://127.0.0.1:$port/#g" \
+  -e "s#http://127.0.0.1:[0-9]*/#http://127.0.0.1:$port/#g" bin/RenraRix.exe.config
 mono bin/LocalServer.exe "$port" stubs/LocalServer/www > run/server.log 2>&1 &
 server=$!
 trap 'kill $server' EXIT
