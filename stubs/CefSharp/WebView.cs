@@ -51,11 +51,6 @@ namespace CefSharp.WinForms
             Html = html;
         }
 
-        public void Load(string url)
-        {
-            Address = url;
-        }
-
         /// <summary>
         /// The page's side of a script call: the script is written out as one line.
         /// </summary>
