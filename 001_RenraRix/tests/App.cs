@@ -35,8 +35,6 @@ namespace RenraRix.Tests
             var lorviVioSettings = typeof(LorviVio.ZenvitorReport).Assembly.GetType("LorviVio.My.MySettings");
             ((System.Configuration.ApplicationSettingsBase)lorviVioSettings.GetProperty("Default").GetValue(null))["ReportUrl"] = "http://127.0.0.1:18766/report";
             MakePhone("Phone1");
-            string french = Path.Combine(Application.StartupPath, "lang", "French.xml");
-            File.WriteAllText(french, "<Language LangName=\"Français\"><Item Key=\"Feedback\">Commentaires</Item></Language>");
             Console.SetOut(Page);
             var shown = new ManualResetEvent(false);
             var ui = new Thread(() =>
@@ -49,7 +47,6 @@ namespace RenraRix.Tests
             ui.IsBackground = true;
             ui.Start();
             shown.WaitOne(60000);
-            File.Delete(french);
             Page.Wait(l => l.StartsWith("ResponseAddDevice(") && l.Contains("Phone1"));
         }
 

@@ -78,9 +78,17 @@ namespace RenraRix.Tests
         {
             App.Server.Files["/update.xml"] = "<item><version>9.1</version><url>http://127.0.0.1:18766/setup.zip</url><changelog>Notes</changelog><push height=\"80\"><en>&lt;p&gt;News&lt;/p&gt;</en></push></item>";
             App.Send("CheckUpdates", new { });
-            var update = App.WaitForForm(f => f.GetType().Name == "frmUpdate" && f.Controls.Cast<System.Windows.Forms.Control>().Any(c => c.Text.Contains("( V9.1 )")));
-            App.Close(update);
+            Func<Form, bool> offered = f => f.GetType().Name == "frmUpdate" && f.Controls.Cast<System.Windows.Forms.Control>().Any(c => c.Text.Contains("( V9.1 )"));
+            var update = App.WaitForForm(offered);
+            update.Invoke(new Action(() => ((Button)update.Controls["buttonRemindLater"]).PerformClick()));
             Assert.Contains("News", File.ReadAllText(Path.Combine(Global.AppdataDir, "push.html")));
+
+            // While "Remind me later" holds, an automatic check shows nothing; a manual one does.
+            App.OnUi(() => { Program.MainForm.CheckForUpdates(false); return true; });
+            Thread.Sleep(1500);
+            Assert.DoesNotContain(Application.OpenForms.Cast<Form>().ToArray(), f => f.GetType().Name == "frmUpdate");
+            App.Send("CheckUpdates", new { });
+            App.Close(App.WaitForForm(offered));
 
             App.Server.Files["/update.xml"] = "<item><version>2.4.4</version></item>";
             App.Send("CheckUpdates", new { });
@@ -111,14 +119,14 @@ namespace RenraRix.Tests
         public void LanguagesAreListedAndSwitched()
         {
             var all = JToken.Parse(App.Param("GetAllLanguage"))["languages"];
-            Assert.Contains(all, l => (string)l["code"] == "French" && (string)l["name"] == "Français");
-            Program.MainForm.XWebView.Call("GetParam {\"Key\":\"SetCurLanguage\",\"Value\":{\"Language\":\"French\"}}");
-            Assert.Equal("French", (string)JToken.Parse(App.Param("GetCurLanguage"))["language"]);
-            Assert.Equal("Commentaires", Program.MainForm.XWebView.Call("GetLanguage langFeedback false"));
+            Assert.Contains(all, l => (string)l["code"] == "German" && (string)l["name"] == "Deutsch");
+            Program.MainForm.XWebView.Call("GetParam {\"Key\":\"SetCurLanguage\",\"Value\":{\"Language\":\"German\"}}");
+            Assert.Equal("German", (string)JToken.Parse(App.Param("GetCurLanguage"))["language"]);
+            Assert.Equal("Rückmeldung", Program.MainForm.XWebView.Call("GetLanguage langFeedback false"));
             Assert.Equal("Forum", Program.MainForm.XWebView.Call("GetLanguage langForum false"));
             Assert.Equal("NoSuchText", Program.MainForm.XWebView.Call("GetLanguage NoSuchText false"));
             Thread.Sleep(300);
-            Assert.Equal("French", Program.AppSettings.Language);
+            Assert.Equal("German", Program.AppSettings.Language);
             Program.MainForm.XWebView.Call("GetParam {\"Key\":\"SetCurLanguage\",\"Value\":{\"Language\":\"English\"}}");
             Assert.Equal("English", (string)JToken.Parse(App.Param("GetCurLanguage"))["language"]);
         }
@@ -126,10 +134,11 @@ namespace RenraRix.Tests
         [Fact]
         public void TheLicenceRefusesEveryCodeAndTheTrialStays()
         {
-            Assert.Equal("0", App.Param("GetRegisterState"));
             Assert.Equal("3", App.Param("GetTrialLeftDays"));
-            Assert.Equal(0, (int)App.Call("Register", new { Email = "a@b.c", Code = "AAAA-BBBB" })["Value"]["status"]);
+            string file = Path.Combine(License.SaveLocation, "license.dat");
+            File.WriteAllLines(file, new[] { File.ReadAllLines(file)[0], "forged@example.org", "AAAA-BBBB" });
             Assert.Equal("0", App.Param("GetRegisterState"));
+            Assert.Equal(0, (int)App.Call("Register", new { Email = "a@b.c", Code = "AAAA-BBBB" })["Value"]["status"]);
             Assert.Equal(Environment.UserName, App.Param("GetRegisterEmail"));
             Assert.Equal(1, (int)App.Call("RegisterClearInfo", new { })["Value"]["status"]);
         }
@@ -154,7 +163,9 @@ namespace RenraRix.Tests
                 ((Button)form.Controls["Send"]).PerformClick();
                 return true;
             });
-            Assert.Contains("From the window", App.Server.WaitForPost("/feedback"));
+            post = App.Server.WaitForPost("/feedback");
+            Assert.Contains("From the window", post);
+            Assert.Contains("name=\"apptype\"\r\n\r\npro\r\n", post);
             App.Close(form);
         }
 

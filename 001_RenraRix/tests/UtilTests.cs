@@ -74,9 +74,10 @@ namespace RenraRix.Tests
         {
             App.Ensure();
             Assert.Equal("参数错误(无ID)。", (string)App.Call("PhotoGetList", new { Album = "Camera" })["Message"]);
-            App.Send("UtilFeedback", new { });
+            App.Send("UtilFeedback", new { notes = "From the page", contact = "page@example.org" });
             App.Send("Unknown", new { });
             App.Page.Wait(l => l.StartsWith("Unknown(") && l.Contains("未支持的Key"));
+            Assert.Contains("From the page", App.Server.WaitForPost("/feedback"));
             Assert.False(App.Page.Has(l => l.Contains("UtilFeedback")));
         }
     }

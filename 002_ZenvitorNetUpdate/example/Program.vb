@@ -1,6 +1,6 @@
 ' A window that checks for updates as a program does: UpdateExample <update file URL> [auto].
 ' A manual check shows "Checking for updates", then the new version or "latest version"; an
-' automatic check shows a dialog only when an update is offered. The window closes afterwards.
+' automatic check shows a dialog only when an update is offered and "Remind me later" does not hold. The window closes afterwards.
 Module Program
     Sub Main(ByVal args As String())
         Dim owner As New Form With {.Text = "Update example", .Width = 640, .Height = 480}
@@ -8,7 +8,7 @@ Module Program
                                     Updater.OwnerWindow = owner
                                     Updater.AppCastURL = args(0)
                                     Updater.IsAutoCheck = args.Length > 1 AndAlso args(1) = "auto"
-                                    Updater.Start()
+                                    Updater.Start(Not Updater.IsAutoCheck)
                                     owner.BeginInvoke(New Action(Sub()
                                                                      While Updater.IsChecking
                                                                          Application.DoEvents()

@@ -1,6 +1,7 @@
 // Stand-in for the vendor's servers, on this machine only: GET serves the files of the root
-// folder (update files, downloads); POST records the request body in <root>/received/ and answers
-// "ok" (usage report, feedback).
+// folder (update files, downloads; in .xml files 127.0.0.1:8765 becomes this server's own
+// address); POST records the request body in <root>/received/ and answers "ok" (usage report,
+// feedback).
 using System;
 using System.IO;
 using System.Net;
@@ -56,7 +57,9 @@ namespace LocalServer
             else if (file.StartsWith(root) && File.Exists(file))
             {
                 Console.WriteLine("GET /{0}", path);
-                body = File.ReadAllBytes(file);
+                body = file.EndsWith(".xml")
+                    ? Encoding.UTF8.GetBytes(File.ReadAllText(file).Replace("127.0.0.1:8765", context.Request.Url.Authority))
+                    : File.ReadAllBytes(file);
             }
             else
             {

@@ -1,6 +1,6 @@
 // Stand-in for the licence library. Registration asks the program's compare and server-check
-// classes, which ask the licence server's client; that client always refuses here, so no code is
-// ever accepted and no key is made. The trial counts days from the first run, kept beside the
+// classes, and a stored licence counts only when the compare passes it; they ask the licence
+// server's client, which always refuses here, so no code is ever accepted and no key is made. The trial counts days from the first run, kept beside the
 // licence file.
 using System;
 using System.IO;
@@ -96,12 +96,21 @@ public static class License
         File.WriteAllLines(LicenseFile, new[] { firstRun, email, code });
     }
 
+    /// <summary>
+    /// The program's own check of a code; the program hands it in at start.
+    /// </summary>
+    public static ILicenseCompare LicenseCompare { get; set; }
+
+    /// <summary>
+    /// A stored licence counts only when its code passes the program's check.
+    /// </summary>
     public static bool IsRegistered
     {
         get
         {
             string[] lines = Read();
-            return lines.Length > 2 && lines[2].Length > 0;
+            return lines.Length > 2 && lines[2].Length > 0 && LicenseCompare != null &&
+                LicenseCompare.Compare(lines[1], lines[2]) == XWLicense_RegisterState.REGSTATE_SUCCESS;
         }
     }
 

@@ -31,6 +31,7 @@ namespace RenraRix.Control
             XWebView.LoadHtml(Resources.index);
             ZenvitorUpdater.InitAutoUpdate(Application.ProductName, Icon, XPhoneManager.XLanguage.GetCurrentLanguage(), Settings.Default.UpdateUrl,
                 Global.AppdataDir, Global.SettingsFile, PushContentBrowser, LatestVersionText, License.IsRegistered);
+            UpdateCommInfo();
         }
 
         public TipsPanel TipsPanel { get; private set; }
@@ -61,11 +62,12 @@ namespace RenraRix.Control
         }
 
         /// <summary>
-        /// A manual check shows its dialogs; an automatic one only an offered update.
+        /// A manual check shows its dialogs; an automatic one only an offered update, and not
+        /// while "Remind me later" holds.
         /// </summary>
         public void CheckForUpdates(bool isManual)
         {
-            ZenvitorUpdater.startCheck(!isManual, this);
+            ZenvitorUpdater.startCheck(!isManual, this, isManual);
         }
 
         public void DisplayPassportTrialReminder()
@@ -74,7 +76,8 @@ namespace RenraRix.Control
         }
 
         /// <summary>
-        /// After a language change: the settings, the common texts and the push content follow it.
+        /// At start and after a language change: the settings, the common texts and the push
+        /// content follow the current language.
         /// </summary>
         public void UpdateCommInfo()
         {

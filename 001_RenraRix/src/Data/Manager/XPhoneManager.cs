@@ -63,7 +63,8 @@ namespace RenraRix.Data.Manager
         #region Constructor
         /// <summary>
         /// Runs once before first use. It sets up the language component and the shared utility
-        /// before any instance is created, so GetParam and GetLanguage can rely on them.
+        /// before any instance is created, so GetParam and GetLanguage can rely on them, and hands
+        /// the licence check to the licence library.
         /// </summary>
         static XPhoneManager()
         {
@@ -74,6 +75,7 @@ namespace RenraRix.Data.Manager
             // parsing.
             XLanguage.ChangeCurrentLanguage(XLanguage.GetCurrentLanguage());
             XPhoneUtil = new XPhoneUtilClass();
+            CommInfo.AppInfo.LicenseCompare = XPhoneXWCompare;
         }
 
         private XPhoneManager(FormMain mainForm)
@@ -400,9 +402,8 @@ namespace RenraRix.Data.Manager
                 case "StartIOSRecorder": PostResponseUtilUpdateModule(string.Format(@"{{""Name"":""Zenvitor iOS Recorder"",""ID"":110, ""Type"":""pm"",""Execute"":true,""Directory"":"""",""File"":""iOS Recorder.exe"",""Arguments"":""{0}""}}", Uri.EscapeDataString(string.Format(@"-outFolder ""{0}"" -appFolder ""{1}"" -appLang {2}", Program.AppSettings.ScreenshotDir, Global.AppdataDir, XLanguage.GetCurrentLanguage())))
                                                                                        .ToJToken());break;
                 case "StartAndroidRecorder": PostResponseUtilUpdateModule(string.Format(@"{{""Name"":""Zenvitor Android Recorder"",""ID"":100,""Type"":""pm"",""Execute"":true,""Directory"":"""",""File"":""Android Recorder.exe"",""Arguments"":""{0}""}}", Uri.EscapeDataString(string.Format(@"-outFolder ""{0}"" -appFolder ""{1}"" -appLang {2}", Program.AppSettings.ScreenshotDir, Global.AppdataDir, XLanguage.GetCurrentLanguage()))).ToJToken());break;
-                // Accepted on purpose with no reply, so it does not fall through to the
-                // unsupported-key error.
-                case "UtilFeedback": break;
+                // Sent with the logs on a worker thread; the page gets no reply.
+                case "UtilFeedback": PostLocal("UtilFeedback", joValue, v => { XDataReport.ReportFeedback(v, true); return NoAnswer; }); break;
                 // Unknown keys are answered with the key itself as the callback name, so the page
                 // learns which request failed.
                 default: XJavaScript.CallWebkit(joParam["Key"].ToString(), new ReturnErrorFormat<string>("参数错误(未支持的Key：" + joParam["Key"] + ")。")); break;

@@ -56,7 +56,7 @@ namespace Zenvitor.CommUtilities
             public string ProductName { get; set; } = Application.ProductName;
             public string Version { get; set; } = Application.ProductVersion;
             public string UserName { get; set; } = Environment.UserName;
-            public License.ILicenseCompare LicenseCompare { get; set; }
+            public License.ILicenseCompare LicenseCompare { get { return License.LicenseCompare; } set { License.LicenseCompare = value; } }
             public string LicenseSaveLocation { get; set; } = License.SaveLocation;
             public string ActivateType { get; set; } = "SerialNumber";
         }
@@ -263,7 +263,7 @@ namespace Zenvitor.CommUtilities
             form.Controls.Add(send);
             send.Click += (sender, args) =>
             {
-                var feedback = new Feedback(Application.ProductName, Application.ProductVersion, CultureInfo.CurrentUICulture.Name, string.Empty, License.IsRegistered)
+                var feedback = new Feedback(Application.ProductName, RenraRix.Program.AppSettings.Version, CommInfo.UrlInfo.Language, RenraRix.Program.AppSettings.AppType, License.IsRegistered)
                 {
                     Description = description.Text,
                     Contact = contact.Text
