@@ -70,8 +70,11 @@ namespace RenraRix.Tests
             var info = Value("UtilGetBackupDirectoryInfo", new { });
             Assert.Contains(info["Backups"], b => (string)b["Path"] == file && (long)b["Size"] > 0);
             File.Delete(readme);
+            Value("PhoneSetDeviceName", new { ID = "Phone1", Name = "Renamed" });
             Assert.Equal(file, (string)Value("PhoneRestore", new { ID = "Phone1", Path = file }));
             Assert.Equal("readme", File.ReadAllText(readme));
+            Assert.Equal("Renamed", (string)Value("PhoneGetDeviceInfo", new { ID = "Phone1" })["Name"]);
+            Value("PhoneSetDeviceName", new { ID = "Phone1", Name = "Phone1" });
             Assert.Equal("ERROR_NotFound", (string)Value("PhoneRestore", new { ID = "Phone1", Path = readme }));
         }
 

@@ -1,4 +1,6 @@
+using System.Drawing;
 using System.IO;
+using System.IO.Compression;
 using System.Linq;
 using Newtonsoft.Json.Linq;
 using Xunit;
@@ -39,6 +41,7 @@ namespace RenraRix.Tests
             Assert.Equal(new[] { "Camera" }, Names(Value("PhotoGetAlbum", new { ID = "Phone1" })));
             Value("PhotoAddAlbum", new { ID = "Phone1", Name = "Trip" });
             Assert.Equal("Holiday", (string)Value("PhotoUpdateAlbumName", new { ID = "Phone1", Album = "Trip", Name = "Holiday" })[0]["ShowName"]);
+            Assert.Equal("ERROR_NotFound", (string)Value("PhotoUpdateAlbumName", new { ID = "Phone1", Name = "Pictures" }));
             var imported = Value("PhotoImport", new { ID = "Phone1", Album = "Holiday", Files = LocalFiles("jpg") });
             Assert.Equal(new[] { "Holiday/one.jpg", "Holiday/two.jpg" }, imported.Select(f => (string)f["ID"]).ToArray());
             Assert.Equal(new[] { "one.jpg", "two.jpg" }, Names(Value("PhotoGetList", new { ID = "Phone1", Album = "Holiday" })));
@@ -47,9 +50,9 @@ namespace RenraRix.Tests
             Assert.Equal(new[] { "a.png", "one.jpg", "a (1).png" }, exported.Select(f => Path.GetFileName((string)f)).ToArray());
             Assert.StartsWith("data:image/png;base64,", (string)Value("PhotoGetShortcut", new { ID = "Phone1", Items = new[] { "Camera/a.png" } }));
             Assert.Equal("ERROR_NotFound", (string)Value("PhotoDeleteMul", new { ID = "Phone1", Items = new[] { "Holiday/none.jpg" } }));
-            Value("PhotoDeleteMul", new { ID = "Phone1", Items = new[] { "Holiday/one.jpg" } });
+            Assert.True((bool)Value("PhotoDeleteMul", new { ID = "Phone1", Items = new[] { "Holiday/one.jpg" } }));
             Assert.Equal(new[] { "two.jpg" }, Names(Value("PhotoGetList", new { ID = "Phone1", Album = "Holiday" })));
-            Value("PhotoDeleteAlbum", new { ID = "Phone1", Album = "Holiday" });
+            Assert.True((bool)Value("PhotoDeleteAlbum", new { ID = "Phone1", Album = "Holiday" }));
             Assert.Equal("ERROR_NotFound", (string)Value("PhotoGetList", new { ID = "Phone1", Album = "Holiday" }));
         }
 
@@ -63,10 +66,10 @@ namespace RenraRix.Tests
                 Assert.Equal(2, Value(kind + "GetList", new { ID = "Phone1" }).Count());
                 string folder = Path.Combine(App.Root, "out-" + kind);
                 Assert.Equal(2, Value(kind + "Export", new { ID = "Phone1", Items = new[] { "one." + kind.ToLower(), "two." + kind.ToLower() }, Path = folder }).Count());
-                Value(kind + "DeleteMul", new { ID = "Phone1", Items = new[] { "one." + kind.ToLower() } });
+                Assert.True((bool)Value(kind + "DeleteMul", new { ID = "Phone1", Items = new[] { "one." + kind.ToLower() } }));
                 Assert.Single(Value(kind + "GetList", new { ID = "Phone1" }));
             }
-            Assert.True(Value("RingtoneSet", new { ID = "Phone1", Items = new[] { "two.ringtone" } }) != null);
+            Assert.True((bool)Value("RingtoneSet", new { ID = "Phone1", Items = new[] { "two.ringtone" } }));
             Assert.Contains("two.ringtone", File.ReadAllText(Path.Combine(App.PhonesDir, "Phone1", "device.json")));
             Assert.Empty(Value("EBookGetAlbum", new { ID = "Phone1" }));
         }
@@ -75,14 +78,33 @@ namespace RenraRix.Tests
         public void AppsInstallBackUpMoveAndUninstall()
         {
             App.Ensure();
-            Value("AppInstall", new { ID = "Phone1", Files = LocalFiles("apk") });
+            var packages = LocalFiles("apk");
+            File.Delete(packages[0]);
+            using (var zip = ZipFile.Open(packages[0], ZipArchiveMode.Create))
+            using (var icon = new Bitmap(48, 48))
+            using (var stream = zip.CreateEntry("res/mipmap-hdpi/ic_launcher.png").Open())
+            {
+                Graphics.FromImage(icon).Clear(Color.Red);
+                icon.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
+            }
+            Value("AppInstall", new { ID = "Phone1", Files = packages });
             Assert.Equal(new[] { "one.apk", "two.apk" }, Names(Value("AppGetList", new { ID = "Phone1" })));
             string backup = Path.Combine(App.Root, "apps");
             Assert.True(File.Exists((string)Value("AppBackup", new { ID = "Phone1", Items = new[] { "one.apk" }, Path = backup })[0]));
-            Assert.StartsWith("data:image/png;base64,", (string)Value("AppGetIcon", new { ID = "Phone1", Items = new[] { "one.apk" } }));
+            Assert.Equal(Color.Red.ToArgb(), IconCentre("one.apk").ToArgb());
+            Assert.NotEqual(Color.Red.ToArgb(), IconCentre("two.apk").ToArgb());
             Assert.Equal("SDCard/two.apk", (string)Value("AppMove", new { ID = "Phone1", Album = "SDCard", Items = new[] { "two.apk" } })[0]["ID"]);
-            Value("AppUninstall", new { ID = "Phone1", Items = new[] { "one.apk" } });
-            Assert.Empty(Value("AppGetList", new { ID = "Phone1" }));
+            Assert.True((bool)Value("AppUninstall", new { ID = "Phone1", Items = new[] { "one.apk" } }));
+            Assert.Equal(new[] { "SDCard/two.apk" }, Value("AppGetList", new { ID = "Phone1" }).Select(f => (string)f["ID"]).ToArray());
+        }
+
+        private static Color IconCentre(string app)
+        {
+            string data = (string)Value("AppGetIcon", new { ID = "Phone1", Items = new[] { app } });
+            using (var icon = new Bitmap(new MemoryStream(System.Convert.FromBase64String(data.Substring("data:image/png;base64,".Length)))))
+            {
+                return icon.GetPixel(60, 60);
+            }
         }
 
         [Fact]
@@ -98,11 +120,13 @@ namespace RenraRix.Tests
             File.WriteAllText(Path.Combine(local, "top.txt"), "top");
             File.WriteAllText(Path.Combine(local, "inner", "deep.txt"), "deep");
             Assert.Equal("Docs/tree", (string)Value("FileImportDirectory", new { ID = "Phone1", Album = "Docs", Path = local })["ID"]);
+            Assert.Equal("ERROR_NotFound", (string)Value("FileImportDirectory", new { ID = "Phone1", Album = "Docs", Path = local + "-missing" }));
+            Assert.False(Directory.Exists(Path.Combine(App.PhonesDir, "Phone1", "File", "Docs", "tree-missing")));
             Assert.Equal(new[] { "deep.txt" }, Names(Value("FileGetList", new { ID = "Phone1", Path = "Docs/tree/inner" })));
             Value("FileImport", new { ID = "Phone1", Album = "Docs", Files = LocalFiles("txt") });
             string folder = Path.Combine(App.Root, "files");
             Assert.Equal("deep", File.ReadAllText((string)Value("FileExport", new { ID = "Phone1", Items = new[] { "Docs/tree/inner/deep.txt" }, Path = folder })[0]));
-            Value("FileDelete", new { ID = "Phone1", Items = new[] { "Docs" } });
+            Assert.True((bool)Value("FileDelete", new { ID = "Phone1", Items = new[] { "Docs" } }));
             Assert.Equal("ERROR_NotFound", (string)Value("FileGetInfo", new { ID = "Phone1", Items = new[] { "Docs" } }));
             Assert.Equal("ERROR_NotFound", (string)Value("FileGetList", new { ID = "Phone1", Path = "../.." }));
         }

@@ -16,7 +16,9 @@ namespace RenraRix.Tests
         {
             string file = Path.Combine(App.Root, key + ".xml");
             File.WriteAllText(file, "already here");
-            return (string)Value(key, new { ID = "Phone1", Path = file });
+            string exported = (string)Value(key, new { ID = "Phone1", Path = file });
+            new System.Xml.XmlDocument().Load(exported);
+            return exported;
         }
 
         [Fact]
@@ -24,9 +26,8 @@ namespace RenraRix.Tests
         {
             App.Ensure();
             string friends = (string)Value("ContactAddGroup", new { ID = "Phone1", Name = "Friends" })["ID"];
-            Value("ContactAddGroup", new { ID = "Phone1", Name = "Work" });
-            Value("ContactUpdateGroupName", new { ID = "Phone1", GroupID = friends, Name = "Family" });
-            Assert.Equal(new[] { "Family", "Work" }, Value("ContactGetGroup", new { ID = "Phone1" }).Select(g => (string)g["GroupName"]).ToArray());
+            string work = (string)Value("ContactAddGroup", new { ID = "Phone1", Name = "Work" })["ID"];
+            Assert.Equal("ERROR_NotFound", (string)Value("ContactUpdateGroupName", new { ID = "Phone1", GroupID = "99", Name = "None" }));
 
             string head = Path.Combine(App.Root, "head.png");
             using (var big = new Bitmap(1028, 600))
@@ -40,10 +41,16 @@ namespace RenraRix.Tests
             }
             string bob = (string)Value("ContactUpdate", new { ID = "Phone1", Item = new { ShowName = "Bob" } })["ID"];
             Value("ContactUpdate", new { ID = "Phone1", Item = new { ID = bob, ShowName = "Bobby" } });
+            Assert.Equal("ERROR_NotFound", (string)Value("ContactUpdate", new { ID = "Phone1", Item = new { ID = "55", ShowName = "Nobody" } }));
             Value("ContactMoveMul", new { ID = "Phone1", Items = new[] { bob }, Group = friends });
+            Value("ContactMoveMul", new { ID = "Phone1", Items = new[] { bob }, Group = work });
+            Value("ContactUpdateGroupName", new { ID = "Phone1", GroupID = friends, Name = "Family" });
+            Value("ContactDeleteGroup", new { ID = "Phone1", Items = new[] { work } });
+            Assert.Equal(new[] { "Family" }, Value("ContactGetGroup", new { ID = "Phone1" }).Select(g => (string)g["GroupName"]).ToArray());
             var list = Value("ContactGetList", new { ID = "Phone1" });
             Assert.Equal(new[] { "Ann", "Bobby" }, list.Select(c => (string)c["ShowName"]).ToArray());
-            Assert.Equal("Family", (string)list[1]["Group"][0]["GroupName"]);
+            Assert.Equal(new[] { "Family" }, list[1]["Group"].Select(g => (string)g["GroupName"]).ToArray());
+            Assert.Equal("heads/" + ann["ID"] + ".png", (string)list[0]["Head"]);
             Assert.Equal("555-1", (string)list[0]["Phone"][0]["Name"]);
 
             string file = Export("ContactExport");

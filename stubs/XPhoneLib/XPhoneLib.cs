@@ -349,9 +349,10 @@ namespace XPhoneLib
                 case "Backup":
                     return Backup((string)request["File"], (string)request["Param"]);
                 case "Restore":
+                    // The phone keeps its own identity (device.json).
                     using (var zip = ZipFile.OpenRead((string)request["File"]))
                     {
-                        foreach (var entry in zip.Entries.Where(e => e.Name.Length > 0))
+                        foreach (var entry in zip.Entries.Where(e => e.Name.Length > 0 && e.FullName != "device.json"))
                         {
                             string target = Path.Combine(_dir, entry.FullName);
                             Directory.CreateDirectory(Path.GetDirectoryName(target));
@@ -416,7 +417,8 @@ namespace XPhoneLib
                     return XPhone_ErrorCode.NoERROR_process;
                 case "Update":
                     // Each item of the document replaces the stored one with its ID; an item with
-                    // no ID, or ID -1, is added under a new ID. The stored items are returned.
+                    // no ID, or ID -1, is added under a new ID, and an ID that is not stored is not
+                    // found. The stored items are returned.
                     var items = XDocument.Parse((string)request["Items"]);
                     if (store == null)
                     {
@@ -427,17 +429,25 @@ namespace XPhoneLib
                     foreach (var item in items.Root.Elements())
                     {
                         string id = (string)item.Attribute("ID");
-                        var old = id == null ? null : store.Root.Elements().FirstOrDefault(e => (string)e.Attribute("ID") == id);
-                        if (old != null)
+                        bool isNew = id == null || id == "-1";
+                        var old = isNew ? null : store.Root.Elements().FirstOrDefault(e => (string)e.Attribute("ID") == id);
+                        if (!isNew && old == null)
                         {
-                            old.ReplaceWith(item);
+                            return XPhone_ErrorCode.ERROR_NotFound;
+                        }
+                        if (isNew)
+                        {
+                            item.SetAttributeValue("ID", (++next).ToString());
+                        }
+                        StoreHead(item);
+                        if (isNew)
+                        {
+                            store.Root.Add(item);
                         }
                         else
                         {
-                            item.SetAttributeValue("ID", (++next).ToString());
-                            store.Root.Add(item);
+                            old.ReplaceWith(item);
                         }
-                        StoreHead(item);
                         saved.Add(item);
                     }
                     store.Save(StoreFile(category));
@@ -540,9 +550,10 @@ namespace XPhoneLib
                     {
                         return XPhone_ErrorCode.ERROR_NotFound;
                     }
+                    // Apps moved into a folder are still installed, so apps are listed from all folders.
                     var entries = category == "File"
                         ? Directory.GetDirectories(album).OrderBy(d => d).Concat(Directory.GetFiles(album).OrderBy(f => f))
-                        : Directory.GetFiles(album).OrderBy(f => f);
+                        : Directory.GetFiles(album, "*", category == "App" ? SearchOption.AllDirectories : SearchOption.TopDirectoryOnly).OrderBy(f => f);
                     result = Describe(category, entries);
                     break;
                 case "Info":
@@ -570,6 +581,10 @@ namespace XPhoneLib
                     Directory.Delete(album, true);
                     break;
                 case "RenameAlbum":
+                    if (!Directory.Exists(album) || album == FullPath(category, string.Empty))
+                    {
+                        return XPhone_ErrorCode.ERROR_NotFound;
+                    }
                     string renamed = Path.Combine(Path.GetDirectoryName(album), (string)request["Name"]);
                     Directory.Move(album, renamed);
                     result = Describe(category, new[] { renamed });
@@ -626,6 +641,29 @@ namespace XPhoneLib
                         moved.Add(target);
                     }
                     result = Describe(category, moved);
+                    break;
+                case "Icon":
+                    // An app package is a zip archive: its own launcher icon as base64 PNG, or
+                    // nothing when it has none (or is no archive).
+                    try
+                    {
+                        using (var zip = ZipFile.OpenRead(FullPath(category, ids.Single())))
+                        {
+                            var icon = zip.Entries.Where(e => e.FullName.StartsWith("res/") && e.Name.StartsWith("ic_launcher") && e.Name.EndsWith(".png")).OrderByDescending(e => e.Length).FirstOrDefault();
+                            if (icon != null)
+                            {
+                                using (var stream = icon.Open())
+                                using (var png = new MemoryStream())
+                                {
+                                    stream.CopyTo(png);
+                                    result = Convert.ToBase64String(png.ToArray());
+                                }
+                            }
+                        }
+                    }
+                    catch (InvalidDataException)
+                    {
+                    }
                     break;
                 case "Set":
                     // Ringtone or Wallpaper: the item is kept in device.json.

@@ -70,13 +70,9 @@ namespace RenraRix.Data.Manager
         /// <summary>
         /// Adds the page's Item, or changes the stored one with its ID; the answer is the stored item.
         /// </summary>
-        private void PostItemUpdate(string key, JToken joValue, ItemStore store, Func<XPhoneBaseItem, XPhoneBaseItem> prepare = null)
+        private void PostItemUpdate(string key, JToken joValue, ItemStore store)
         {
-            PostDevice(key, joValue, (device, v) =>
-            {
-                var item = (XPhoneBaseItem)v["Item"].ToObject(store.ItemType);
-                return UpdateItems(device, store, new[] { prepare == null ? item : prepare(item) }).FirstOrDefault();
-            });
+            PostDevice(key, joValue, (device, v) => UpdateItems(device, store, new[] { (XPhoneBaseItem)v["Item"].ToObject(store.ItemType) }).FirstOrDefault());
         }
 
         private void PostItemDelete(string key, JToken joValue, ItemStore store)
@@ -137,14 +133,42 @@ namespace RenraRix.Data.Manager
             PostDevice("ContactAddGroup", joValue, (device, v) => UpdateItems(device, ContactGroups, new XPhoneBaseItem[] { new ContactGroupInfo { GroupName = Convert.ToString(v["Name"]) } }).FirstOrDefault());
         }
 
+        /// <summary>
+        /// The contacts of the groups follow them: with a name they are renamed, without they are
+        /// taken out.
+        /// </summary>
+        private static void UpdateContactGroups(IXPhoneDevice device, string[] groupIds, string name)
+        {
+            var contacts = ListItems(device, Contacts).Cast<ContactInfo>().Where(c => c.Group != null && c.Group.Any(g => groupIds.Contains(g.ID))).ToArray();
+            foreach (var contact in contacts)
+            {
+                contact.Group = name == null ? contact.Group.Where(g => !groupIds.Contains(g.ID)).ToArray()
+                    : contact.Group.Select(g => groupIds.Contains(g.ID) ? new ContactGroupInfo { ID = g.ID, GroupName = name } : g).ToArray();
+            }
+            if (contacts.Length > 0)
+            {
+                UpdateItems(device, Contacts, contacts);
+            }
+        }
+
         private void PostResponseContactDeleteGroup(JToken joValue)
         {
-            PostItemDelete("ContactDeleteGroup", joValue, ContactGroups);
+            PostDevice("ContactDeleteGroup", joValue, (device, v) =>
+            {
+                Invoke(device, new { Op = "Delete", ContactGroups.Category, IDs = Strings(v["Items"]) });
+                UpdateContactGroups(device, Strings(v["Items"]), null);
+                return true;
+            });
         }
 
         private void PostResponseContactUpdateGroupName(JToken joValue)
         {
-            PostDevice("ContactUpdateGroupName", joValue, (device, v) => UpdateItems(device, ContactGroups, new XPhoneBaseItem[] { new ContactGroupInfo { ID = Convert.ToString(v["GroupID"]), GroupName = Convert.ToString(v["Name"]) } }).FirstOrDefault());
+            PostDevice("ContactUpdateGroupName", joValue, (device, v) =>
+            {
+                var group = UpdateItems(device, ContactGroups, new XPhoneBaseItem[] { new ContactGroupInfo { ID = Convert.ToString(v["GroupID"]), GroupName = Convert.ToString(v["Name"]) } }).FirstOrDefault();
+                UpdateContactGroups(device, new[] { group.ID }, Convert.ToString(v["Name"]));
+                return group;
+            });
         }
 
         private void PostResponseContactGetList(JToken joValue)
@@ -153,20 +177,22 @@ namespace RenraRix.Data.Manager
         }
 
         /// <summary>
-        /// A head image on this computer larger than 514x514 is scaled down to fit first.
+        /// A head image on this computer larger than 514x514 is scaled down to fit first, into a
+        /// temporary file deleted once the device has it.
         /// </summary>
         private void PostResponseContactUpdate(JToken joValue)
         {
-            PostItemUpdate("ContactUpdate", joValue, Contacts, item =>
+            PostDevice("ContactUpdate", joValue, (device, v) =>
             {
-                var contact = (ContactInfo)item;
+                var contact = v["Item"].ToObject<ContactInfo>();
+                string file = null;
                 if (!string.IsNullOrEmpty(contact.Head) && File.Exists(contact.Head))
                 {
                     using (var head = Image.FromFile(contact.Head))
                     {
                         double ratio = Math.Min(1.0, Math.Min(MaxHeadSize.Width * 1.0 / head.Width, MaxHeadSize.Height * 1.0 / head.Height));
                         var size = new Size((int)Math.Round(head.Width * ratio), (int)Math.Round(head.Height * ratio));
-                        string file = ".png".GetTempFilePath1();
+                        file = ".png".GetTempFilePath1();
                         using (var scaled = head.ScaleImage(size, ImageLayout.Stretch, InterpolationMode.HighQualityBicubic))
                         {
                             scaled.Save(file, ImageFormat.Png);
@@ -175,7 +201,17 @@ namespace RenraRix.Data.Manager
                         contact.UpdateHead = OperationType.Update;
                     }
                 }
-                return contact;
+                try
+                {
+                    return UpdateItems(device, Contacts, new XPhoneBaseItem[] { contact }).FirstOrDefault();
+                }
+                finally
+                {
+                    if (file != null)
+                    {
+                        File.Delete(file);
+                    }
+                }
             });
         }
 

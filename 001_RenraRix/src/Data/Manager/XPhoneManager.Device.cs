@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
+using System.Text;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using Newtonsoft.Json.Linq;
@@ -218,10 +219,21 @@ namespace RenraRix.Data.Manager
             }
         }
 
+        /// <summary>
+        /// Declares UTF-8, the encoding the text is written to files in.
+        /// </summary>
+        private class Utf8StringWriter : StringWriter
+        {
+            public override Encoding Encoding
+            {
+                get { return Encoding.UTF8; }
+            }
+        }
+
         private static string ToXml(object document, string root = null)
         {
             var serializer = root == null ? new XmlSerializer(document.GetType()) : new XmlSerializer(document.GetType(), new XmlRootAttribute(root));
-            using (var writer = new StringWriter())
+            using (var writer = new Utf8StringWriter())
             {
                 serializer.Serialize(writer, document);
                 return writer.ToString();

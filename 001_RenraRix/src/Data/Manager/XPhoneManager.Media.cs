@@ -38,9 +38,16 @@ namespace RenraRix.Data.Manager
             PostDevice(key, joValue, (device, v) => InvokeList(device, key, v, new JObject { ["Op"] = "List", ["Category"] = category, ["Album"] = v[albumField] }, ReadFiles));
         }
 
+        /// <summary>
+        /// The answer is the items the device names, or true when it names none (deletes, set).
+        /// </summary>
         private void PostFileOp(string key, JToken joValue, string category, string op)
         {
-            PostDevice(key, joValue, (device, v) => ReadFiles(Invoke(device, new { Op = op, Category = category, Album = Convert.ToString(v["Album"]), Name = Convert.ToString(v["Name"]), IDs = Strings(v["Items"]) })));
+            PostDevice(key, joValue, (device, v) =>
+            {
+                string result = Invoke(device, new { Op = op, Category = category, Album = Convert.ToString(v["Album"]), Name = Convert.ToString(v["Name"]), IDs = Strings(v["Items"]) });
+                return result.Length == 0 ? (object)true : ReadFiles(result);
+            });
         }
 
         /// <summary>
@@ -86,17 +93,19 @@ namespace RenraRix.Data.Manager
         }
 
         /// <summary>
-        /// A 120x120 PNG of the item: the picture itself, or else the icon of its file type.
+        /// A 120x120 PNG of the item: an app's own icon from the device, the picture itself, or
+        /// else the icon of its file type.
         /// </summary>
         private void PostFileShortcut(string key, JToken joValue, string category)
         {
             PostDevice(key, joValue, (device, v) =>
             {
-                string file = ExportFiles(device, key, v, category, Path.Combine(Path.GetTempPath(), Application.ProductName)).Single();
+                string icon = category == "App" ? Invoke(device, new { Op = "Icon", Category = category, IDs = Strings(v["Items"]) }) : string.Empty;
+                string file = icon.Length > 0 ? null : ExportFiles(device, key, v, category, Path.Combine(Path.GetTempPath(), Application.ProductName)).Single();
                 Image source;
                 try
                 {
-                    source = Image.FromFile(file);
+                    source = file == null ? new Bitmap(new MemoryStream(Convert.FromBase64String(icon))) : Image.FromFile(file);
                 }
                 catch (OutOfMemoryException)
                 {
@@ -200,7 +209,14 @@ namespace RenraRix.Data.Manager
         /// </summary>
         private void PostResponseFileImportDirectory(JToken joValue)
         {
-            PostDevice("FileImportDirectory", joValue, (device, v) => ReadFiles(ImportDirectory(device, v, Convert.ToString(v["Album"]), Convert.ToString(v["Path"]))).Single());
+            PostDevice("FileImportDirectory", joValue, (device, v) =>
+            {
+                if (!Directory.Exists(Convert.ToString(v["Path"])))
+                {
+                    throw new XPhoneException(XPhone_ErrorCode.ERROR_NotFound);
+                }
+                return ReadFiles(ImportDirectory(device, v, Convert.ToString(v["Album"]), Convert.ToString(v["Path"]))).Single();
+            });
         }
 
         private string ImportDirectory(IXPhoneDevice device, JToken joValue, string album, string folder)
