@@ -1,7 +1,7 @@
 // Stand-in for the licence library. Registration asks the program's compare and server-check
 // classes, and a stored licence counts only when the compare passes it; they ask the licence
-// server's client, which always refuses here, so no code is ever accepted and no key is made. The trial counts days from the first run, kept beside the
-// licence file.
+// server's client, which always refuses here, so no code is ever accepted and no key is made. The
+// trial counts days from the first run, kept beside the licence file.
 using System;
 using System.IO;
 using System.Windows.Forms;

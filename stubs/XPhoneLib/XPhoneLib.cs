@@ -431,13 +431,13 @@ namespace XPhoneLib
                         string id = (string)item.Attribute("ID");
                         bool isNew = id == null || id == "-1";
                         var old = isNew ? null : store.Root.Elements().FirstOrDefault(e => (string)e.Attribute("ID") == id);
-                        if (!isNew && old == null)
-                        {
-                            return XPhone_ErrorCode.ERROR_NotFound;
-                        }
                         if (isNew)
                         {
                             item.SetAttributeValue("ID", (++next).ToString());
+                        }
+                        else if (old == null)
+                        {
+                            return XPhone_ErrorCode.ERROR_NotFound;
                         }
                         StoreHead(item);
                         if (isNew)
@@ -532,6 +532,14 @@ namespace XPhoneLib
             return new XDocument(new XElement("Files", fulls.Select(f => Describe(category, f)))).ToString();
         }
 
+        /// <summary>
+        /// An album is an existing folder below the category's own folder.
+        /// </summary>
+        private bool IsAlbum(string category, string full)
+        {
+            return Directory.Exists(full) && full != FullPath(category, string.Empty);
+        }
+
         private XPhone_ErrorCode FileInvoke(string op, string category, JObject request, out string result)
         {
             result = string.Empty;
@@ -574,14 +582,14 @@ namespace XPhoneLib
                     result = Describe(category, new[] { created });
                     break;
                 case "DeleteAlbum":
-                    if (!Directory.Exists(album) || album == FullPath(category, string.Empty))
+                    if (!IsAlbum(category, album))
                     {
                         return XPhone_ErrorCode.ERROR_NotFound;
                     }
                     Directory.Delete(album, true);
                     break;
                 case "RenameAlbum":
-                    if (!Directory.Exists(album) || album == FullPath(category, string.Empty))
+                    if (!IsAlbum(category, album))
                     {
                         return XPhone_ErrorCode.ERROR_NotFound;
                     }

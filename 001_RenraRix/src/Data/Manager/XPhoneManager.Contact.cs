@@ -155,8 +155,9 @@ namespace RenraRix.Data.Manager
         {
             PostDevice("ContactDeleteGroup", joValue, (device, v) =>
             {
-                Invoke(device, new { Op = "Delete", ContactGroups.Category, IDs = Strings(v["Items"]) });
-                UpdateContactGroups(device, Strings(v["Items"]), null);
+                var ids = Strings(v["Items"]);
+                Invoke(device, new { Op = "Delete", ContactGroups.Category, IDs = ids });
+                UpdateContactGroups(device, ids, null);
                 return true;
             });
         }

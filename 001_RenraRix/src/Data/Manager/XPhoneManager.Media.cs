@@ -211,11 +211,12 @@ namespace RenraRix.Data.Manager
         {
             PostDevice("FileImportDirectory", joValue, (device, v) =>
             {
-                if (!Directory.Exists(Convert.ToString(v["Path"])))
+                string folder = Convert.ToString(v["Path"]);
+                if (!Directory.Exists(folder))
                 {
                     throw new XPhoneException(XPhone_ErrorCode.ERROR_NotFound);
                 }
-                return ReadFiles(ImportDirectory(device, v, Convert.ToString(v["Album"]), Convert.ToString(v["Path"]))).Single();
+                return ReadFiles(ImportDirectory(device, v, Convert.ToString(v["Album"]), folder)).Single();
             });
         }
 
