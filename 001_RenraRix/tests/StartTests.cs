@@ -53,6 +53,28 @@ namespace RenraRix.Tests
         }
 
         [Fact]
+        public void WebViewsAreReleasedAndDisabledButtonsFade()
+        {
+            App.Ensure();
+            Assert.True(App.OnUi(() =>
+            {
+                var view = new RenraRix.Component.X.Controls.XWebView(Program.MainForm);
+                view.Dispose();
+                return view.IsDisposed;
+            }));
+            Assert.InRange(App.OnUi(() =>
+            {
+                var normal = new System.Drawing.Bitmap(4, 4);
+                normal.SetPixel(0, 0, System.Drawing.Color.Red);
+                using (var button = new Zenvitor.AudioRecorder.Free.Controls.Common.ImageButton { NormalImage = normal })
+                {
+                    button.Enabled = false;
+                    return (int)((System.Drawing.Bitmap)button.Image).GetPixel(0, 0).A;
+                }
+            }), 120, 135);
+        }
+
+        [Fact]
         public void FileDialogsAnswerWhatIsChosen()
         {
             App.Ensure();

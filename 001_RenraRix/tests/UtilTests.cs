@@ -5,6 +5,7 @@ using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
+using RenraRix.Util.Extension;
 using Xunit;
 using static RenraRix.Tests.App;
 
@@ -64,9 +65,29 @@ namespace RenraRix.Tests
                 Thread.Sleep(100);
             }
             Assert.Equal("-a b c", File.ReadAllText(output).Trim());
+            string outside = Path.Combine(App.Root, "outside.sh");
+            File.WriteAllText(outside, "#!/bin/sh\necho outside > " + output + ".outside\n");
+            System.Diagnostics.Process.Start("chmod", "+x " + outside).WaitForExit();
+            Assert.Equal("ERROR_NotFound", (string)Value("UtilUpdateModule", new { Execute = true, Directory = App.Root, File = "outside.sh" }));
+            File.Delete(output);
+            App.Send("StartProcess", new { Path = outside, Arguments = "" });
+            App.Send("StartProcess", new { Path = Path.Combine("TestModule", "module.sh"), Arguments = "started" });
+            for (int i = 0; i < 50 && !File.Exists(output); i++)
+            {
+                Thread.Sleep(100);
+            }
+            Thread.Sleep(500);
+            Assert.Equal("started", File.ReadAllText(output).Trim());
+            Assert.False(File.Exists(output + ".outside"));
             Directory.Delete(dir, true);
             App.Send("StartAndroidRecorder", new { });
             Assert.Equal("ERROR_NotFound", (string)App.Answer("ResponseUtilUpdateModule")["Value"]);
+        }
+
+        [Fact]
+        public void RelativePathsStopAtTheFirstDifferentSegment()
+        {
+            Assert.Equal(@"..\..\a\b\c", @"C:\a\b\c".RelativeTo1(@"C:\x\b"));
         }
 
         [Fact]

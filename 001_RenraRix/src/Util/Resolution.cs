@@ -181,7 +181,7 @@ namespace RenraRix.Util
                             if (showCenter)
                             {
                                 //屏幕居中
-                                location = new Point((workingArea.Width - size.Width) / 2, (workingArea.Height - size.Height) / 2);
+                                location = new Point(workingArea.Left + (workingArea.Width - size.Width) / 2, workingArea.Top + (workingArea.Height - size.Height) / 2);
                             }
                             else
                             {
@@ -263,7 +263,7 @@ namespace RenraRix.Util
                             if (showCenter)
                             {
                                 //屏幕居中
-                                location = new Point((workingArea.Width - size.Width) / 2, (workingArea.Height - size.Height) / 2);
+                                location = new Point(workingArea.Left + (workingArea.Width - size.Width) / 2, workingArea.Top + (workingArea.Height - size.Height) / 2);
                             }
                             else
                             {

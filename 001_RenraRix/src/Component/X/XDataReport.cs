@@ -97,10 +97,9 @@ namespace RenraRix.Component.X
 
             try
             {
-                // A missing "notes" or "contact" key yields null here, so ToString throws and the
-                // catch leaves the field unset. A missing "notes" also skips reading "contact".
-                report.Description = joFeedback["notes"].ToString();
-                report.Contact = joFeedback["contact"].ToString();
+                // A missing "notes" or "contact" key leaves that field unset.
+                report.Description = joFeedback["notes"]?.ToString();
+                report.Contact = joFeedback["contact"]?.ToString();
             }
             catch
             {

@@ -123,13 +123,13 @@ namespace RenraRix.Data.Manager
             PostLocal("UtilUpdateModule", joValue, v =>
             {
                 string file = Path.Combine(Application.StartupPath, Convert.ToString(v["Directory"]), Convert.ToString(v["File"]));
-                if (!File.Exists(file))
+                if (!File.Exists(file) || !file.IsInFolder1(Application.StartupPath))
                 {
                     throw new XPhoneException(XPhoneLib.XPhone_ErrorCode.ERROR_NotFound);
                 }
                 if (v["Execute"] != null && v["Execute"].ToObject<bool>())
                 {
-                    Process.Start(new ProcessStartInfo(file, Uri.UnescapeDataString(Convert.ToString(v["Arguments"]))) { UseShellExecute = false, WorkingDirectory = Path.GetDirectoryName(file) });
+                    Process.Start(new ProcessStartInfo(file, Uri.UnescapeDataString(Convert.ToString(v["Arguments"]))) { UseShellExecute = false, WorkingDirectory = Path.GetDirectoryName(file) })?.Dispose();
                 }
                 return file;
             });

@@ -19,6 +19,14 @@ namespace RenraRix.Util.Extension
             return string.Format("{2}{0}{1}{0}", '\"', str, select ? "/select," : string.Empty);
         }
 
+        /// <summary>
+        /// Whether the path, made full, lies inside the folder.
+        /// </summary>
+        public static bool IsInFolder1(this string path, string folder)
+        {
+            return Path.GetFullPath(path).StartsWith(folder.TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase);
+        }
+
         public static void OpenFolderAndSelectFiles(this string folderOrFile, params string[] filesToSelect)
         {
             // Does nothing when the path exists as neither folder nor file.
@@ -182,9 +190,9 @@ namespace RenraRix.Util.Extension
         }
 
         /// <summary>
-        /// Segments are matched case-insensitively by position; matched ones are dropped, and each
-        /// leftover destination segment becomes "..". Example: "C:\a\b\c" to "C:\a\x" gives
-        /// "..\b\c".
+        /// Segments are matched case-insensitively by position up to the first that differs;
+        /// matched ones are dropped, and each leftover destination segment becomes "..". Example:
+        /// "C:\a\b\c" to "C:\a\x" gives "..\b\c".
         /// </summary>
         public static string RelativeTo1(this string strSrc, string strDest, string separator = @"\")
         {
@@ -195,10 +203,11 @@ namespace RenraRix.Util.Extension
 
             for (var i = 0; i < Math.Min(a1.Length, a2.Length); i++)
             {
-                if (string.Equals(a1[i], a2[i], StringComparison.OrdinalIgnoreCase))
+                if (!string.Equals(a1[i], a2[i], StringComparison.OrdinalIgnoreCase))
                 {
-                    a1[i] = a2[i] = null;
+                    break;
                 }
+                a1[i] = a2[i] = null;
             }
 
             a1 = string.Join(@"\", a1).Split(@"\".ToCharArray(), StringSplitOptions.RemoveEmptyEntries);

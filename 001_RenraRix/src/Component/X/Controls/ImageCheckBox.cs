@@ -188,8 +188,7 @@ namespace RenraRix.Component.X.Controls
 
 	    protected override void OnEnabledChanged(EventArgs e)
 	    {
-	        if(!Checked)
-	            base.OnEnabledChanged(e);
+	        base.OnEnabledChanged(e);
 
 	        // Disabled follows Enabled, so both paths treat the control as inactive.
 	        Disabled = !Enabled;

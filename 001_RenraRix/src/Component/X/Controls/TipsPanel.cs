@@ -60,14 +60,28 @@ namespace RenraRix.Component.X.Controls
                     }
                 }
 
-                var flagImage = Resources.FlagOk;
-                graphics.DrawImageUnscaled(flagImage,
-                    new Point(16.GetScaledValue(), (Height - flagImage.Height.GetScaledValue()) / 2));
+                using (var flagImage = Resources.FlagOk)
+                {
+                    graphics.DrawImageUnscaled(flagImage,
+                        new Point(16.GetScaledValue(), (Height - flagImage.Height.GetScaledValue()) / 2));
+                }
 
                 var sizeF = graphics.MeasureString(_tips, Font, Width - 64.GetScaledValue());
-                graphics.DrawString(_tips, Font, new SolidBrush(Color.FromArgb(33, 123, 204)),
-                    new RectangleF(new PointF(56.GetScaledValue(), (Height - sizeF.Height) / 2), sizeF));
+                using (var textBrush = new SolidBrush(Color.FromArgb(33, 123, 204)))
+                {
+                    graphics.DrawString(_tips, Font, textBrush,
+                        new RectangleF(new PointF(56.GetScaledValue(), (Height - sizeF.Height) / 2), sizeF));
+                }
             };
+        }
+
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing)
+            {
+                _timer.Dispose();
+            }
+            base.Dispose(disposing);
         }
 
         public void ShowTips(string tips)

@@ -63,17 +63,29 @@ namespace RenraRix.Component.X.Controls
                         break;
                     case "StartProcess":
                         {
-                            var path = Convert.ToString(jsonParam["Value"]["Path"]);
+                            // Only programs in the program's own folder are started.
+                            var path = Path.GetFullPath(Path.Combine(Application.StartupPath, Convert.ToString(jsonParam["Value"]["Path"])));
+                            if (!path.IsInFolder1(Application.StartupPath))
+                            {
+                                break;
+                            }
                             var startInfo = new ProcessStartInfo(path, Convert.ToString(jsonParam["Value"]["Arguments"]))
                             {
                                 UseShellExecute = false,
                                 WorkingDirectory = Path.GetDirectoryName(path)
                             };
-                            Process.Start(startInfo);
+                            Process.Start(startInfo)?.Dispose();
                         }
                         break;
                     case "ShellOpenPath":
-                        Process.Start("Explorer.exe", Convert.ToString(jsonParam["Value"]["Path"]));
+                        {
+                            // A folder is opened; a file is selected in its folder, not run.
+                            var path = Convert.ToString(jsonParam["Value"]["Path"]);
+                            if (Directory.Exists(path) || File.Exists(path))
+                            {
+                                Process.Start("Explorer.exe", path.ToExplorerParameter(File.Exists(path)))?.Dispose();
+                            }
+                        }
                         break;
                     case "ShellOpenUrl":
                         Convert.ToString(jsonParam["Value"]["Path"]).OpenUrl();

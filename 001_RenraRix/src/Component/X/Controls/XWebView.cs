@@ -192,7 +192,11 @@ namespace RenraRix.Component.X.Controls
 
         protected override void Dispose(bool disposing)
         {
-            XJavaScript.Dispose();
+            if (disposing)
+            {
+                XJavaScript.Dispose();
+            }
+            base.Dispose(disposing);
         }
 
         protected override CreateParams CreateParams

@@ -391,15 +391,14 @@ namespace Zenvitor.AudioRecorder.Free.Controls.Common
                 // opacity.
                 if (!_customBackgroundDisableImage)
                 {
-                    // Throws if both the disabled and the normal background images are null, since
-                    // GetBackgroundImage then returns null.
+                    // With neither a disabled nor a normal background image, both stay null.
                     BackgroundImage = GetBackgroundImage().AlphaImage(127f);
                 }
 
                 if (!_customDisableImage)
                 {
                     // Same null rule as the background: with no DisableImage and no NormalImage,
-                    // GetImage returns null.
+                    // Image stays null.
                     Image = GetImage().AlphaImage(127f);
                 }
             }
@@ -591,9 +590,10 @@ namespace Zenvitor.AudioRecorder.Free.Controls.Common
             get { return base.Enabled; }
             set
             {
-                base.Enabled = value;
+                // Refreshed before the change, so OnEnabledChanged's faded images stay.
                 Disabled = !value;
                 Refresh();
+                base.Enabled = value;
             }
         }
 
