@@ -16,7 +16,10 @@ Friend Class frmChecking
                 If Not Updater.Icon Is Nothing Then m_Window.Icon = Updater.Icon
             End If
             Canceled = False
-            m_Window.ShowDialog()
+            Dim window As frmChecking = m_Window
+            window.ShowDialog()
+            ' CloseWindow only closes it; a closed modal form is disposed here.
+            window.Dispose()
         Catch ex As Exception
         End Try
     End Sub
@@ -61,11 +64,13 @@ Friend Class frmChecking
         Dim g As Graphics = e.Graphics
 
         Dim btop As Integer = buttonCancel.Top - 10
-        g.FillRectangle(New SolidBrush(Color.FromArgb(128, 233, 233, 233)), 0, btop, Me.Width, Me.Height - btop)
+        Using brush As New SolidBrush(Color.FromArgb(128, 233, 233, 233))
+            g.FillRectangle(brush, 0, btop, Me.Width, Me.Height - btop)
+        End Using
         Dim clr As Color = Color.FromArgb(221, 221, 221)
-        Dim pl As New Pen(clr)
-
-        g.DrawLine(pl, 0, btop - 1, Me.Width, btop - 1)
+        Using pl As New Pen(clr)
+            g.DrawLine(pl, 0, btop - 1, Me.Width, btop - 1)
+        End Using
         g.DrawLine(System.Drawing.Pens.White, 0, btop, Me.Width, btop)
     End Sub
 End Class

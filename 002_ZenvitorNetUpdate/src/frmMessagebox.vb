@@ -51,11 +51,13 @@ Public Class frmMessagebox
         ' The grey band starts 10 px above the button, with a grey line and then a white line
         ' along its top.
         Dim btop As Integer = btnOK.Top - 10
-        g.FillRectangle(New SolidBrush(Color.FromArgb(128, 233, 233, 233)), 0, btop, Me.Width, Me.Height - btop)
+        Using brush As New SolidBrush(Color.FromArgb(128, 233, 233, 233))
+            g.FillRectangle(brush, 0, btop, Me.Width, Me.Height - btop)
+        End Using
         Dim clr As Color = Color.FromArgb(221, 221, 221)
-        Dim pl As New Pen(clr)
-
-        g.DrawLine(pl, 0, btop - 1, Me.Width, btop - 1)
+        Using pl As New Pen(clr)
+            g.DrawLine(pl, 0, btop - 1, Me.Width, btop - 1)
+        End Using
         g.DrawLine(System.Drawing.Pens.White, 0, btop, Me.Width, btop)
     End Sub
 

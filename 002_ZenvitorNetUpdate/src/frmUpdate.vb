@@ -139,14 +139,15 @@ Friend Class frmUpdate
 
             For Each fileName As String In files
                 Dim tempFile As String = Path.Combine(Path.GetTempPath(), fileName)
-                Dim tmpFS As Stream = Utils.GetResource(fileName)
-                If tmpFS IsNot Nothing Then
-                    Dim tmpFSArray() As Byte = New Byte(tmpFS.Length - 1) {}
-                    tmpFS.Read(tmpFSArray, 0, tmpFS.Length)
-                    File.WriteAllBytes(tempFile, tmpFSArray)
-                End If
+                Using tmpFS As Stream = Utils.GetResource(fileName)
+                    If tmpFS IsNot Nothing Then
+                        Dim tmpFSArray() As Byte = New Byte(tmpFS.Length - 1) {}
+                        tmpFS.Read(tmpFSArray, 0, tmpFS.Length)
+                        File.WriteAllBytes(tempFile, tmpFSArray)
+                    End If
+                End Using
             Next
-            System.Diagnostics.Process.Start(Path.Combine(Path.GetTempPath(), files(0)), xmlfile)
+            System.Diagnostics.Process.Start(Path.Combine(Path.GetTempPath(), files(0)), """" & xmlfile & """")
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, Lang.GetLang("software_update"))
         End Try
@@ -155,10 +156,12 @@ Friend Class frmUpdate
     Private Sub frmUpdate_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         Dim g As Graphics = e.Graphics
         Dim lineYPoint As Integer = buttonUpdate.Top - 10
-        Dim brush As SolidBrush = New SolidBrush(Color.FromArgb(128, 233, 233, 233))
-        g.FillRectangle(brush, 0, lineYPoint, Me.Width, Me.Height - lineYPoint)
-        Dim linePen As Pen = New Pen(Color.FromArgb(221, 221, 221))
-        g.DrawLine(linePen, 0, lineYPoint - 1, Me.Width, lineYPoint - 1)
+        Using brush As SolidBrush = New SolidBrush(Color.FromArgb(128, 233, 233, 233))
+            g.FillRectangle(brush, 0, lineYPoint, Me.Width, Me.Height - lineYPoint)
+        End Using
+        Using linePen As Pen = New Pen(Color.FromArgb(221, 221, 221))
+            g.DrawLine(linePen, 0, lineYPoint - 1, Me.Width, lineYPoint - 1)
+        End Using
         g.DrawLine(Pens.White, 0, lineYPoint, Me.Width, lineYPoint)
     End Sub
 End Class

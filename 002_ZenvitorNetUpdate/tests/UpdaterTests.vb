@@ -43,6 +43,9 @@ Public Class UpdaterTests
         Assert.Contains("You have version " & Utils.GetVer(New UpdateInfo().InstalledVersion) & " installed", texts)
         Dim xmlPath As String = Path.Combine(Path.GetTempPath(), Utils.GetProductHash() & ".xml")
         File.Delete(xmlPath)
+        Dim download As String = Path.Combine(Path.GetTempPath(), "setup.zip")
+        File.Delete(download)
+        TestHost.Files("/setup.zip") = "setup"
         TestHost.Click(update, "buttonUpdate")
         TestHost.WaitIdle()
         Dim doc As New XmlDocument()
@@ -50,6 +53,12 @@ Public Class UpdaterTests
         Assert.Equal(Utils.Base64.Encoder(TestHost.Url & "setup.zip"), doc.SelectSingleNode("/Zenvitor/Update/DownloadURL").InnerText)
         Assert.Equal("Remind me later", doc.SelectSingleNode("/Zenvitor/Lang/item[@name='button_remind_later']").InnerText)
         Assert.True(File.Exists(Path.Combine(Path.GetTempPath(), "ZenvitorAutoUpdater.exe")))
+        ' The installer read the file it was given and downloaded the update.
+        For i As Integer = 0 To 100
+            If File.Exists(download) Then Exit For
+            Thread.Sleep(100)
+        Next
+        Assert.True(File.Exists(download))
     End Sub
 
     <Fact>
