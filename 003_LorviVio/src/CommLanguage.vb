@@ -153,7 +153,7 @@ Public Class CommLanguage
                     Case "Japanese"
                         Return "フォーラム"
                     Case "Dutch", "Nederlands"
-                        Return "Foorumi"
+                        Return "Forum"
                     Case "ChineseSimplified"
                         Return "在线论坛"
                     Case "ChineseTraditional"

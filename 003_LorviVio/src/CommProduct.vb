@@ -433,7 +433,7 @@ Public Class CommProduct
         Public Shared Function UrlForum(ByVal lang As String) As String
             Select Case lang
                 Case "French"
-                    Return "http://www.vendor-fr.example/forum/telecharger-la-video-f3.html "
+                    Return "http://www.vendor-fr.example/forum/telecharger-la-video-f3.html"
                 Case "Japanese"
                     Return "http://www.vendor-jp.example/forum/video-download-faq-f5.html"
             End Select

@@ -84,6 +84,10 @@ Public Class EasyHttp
 
 		Catch ex As Net.WebException
 			' Only WebException is turned into a string here. Other exceptions reach the caller.
+			' An error status's response is closed, so its connection is freed.
+			If ex.Response IsNot Nothing Then
+				ex.Response.Close()
+			End If
 			Return "Exception:" & ex.Message
 		Finally
 			If reader IsNot Nothing Then

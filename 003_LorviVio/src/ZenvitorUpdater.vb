@@ -368,7 +368,7 @@ Public Class ZenvitorUpdater
             ' Needs non-empty data and a positive size.
             If data <> "" AndAlso width > 0 AndAlso height > 0 Then
                 ' Only one popup exists at a time. Requests are ignored while adsPopupWindow
-                ' is set.
+                ' is set; closing it clears it.
                 If Not adsPopupWindow Is Nothing Then
                     Exit Sub
                 End If
@@ -384,6 +384,7 @@ Public Class ZenvitorUpdater
                     .StartPosition = FormStartPosition.Manual
                     .TopMost = True
                     .Opacity = 0
+                    AddHandler .FormClosed, Sub() adsPopupWindow = Nothing
                     AddHandler .Shown, Sub()
                                            ' Places the window at the bottom-right of the
                                            ' primary screen's working area once it is shown.

@@ -121,7 +121,7 @@ Public Class CommShare
                 openUrlMenuItem.Tag = ShareToInfoItem
                 openUrlMenuItem.ImageScaling = System.Windows.Forms.ToolStripItemImageScaling.None
 
-                If lang = "Japanese" OrElse lang = "Turkish" Then
+                If lang = "Japanese" OrElse lang = "Turkish" OrElse lang = "Türkçe" Then
                     openUrlMenuItem.ToolTipText = String.Format("{1} {0}", getLanguageTextShareTo(lang), ShareToInfoItem.Name)
                 Else
                     openUrlMenuItem.ToolTipText = String.Format("{0} {1}", getLanguageTextShareTo(lang), ShareToInfoItem.Name)
