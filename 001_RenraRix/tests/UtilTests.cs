@@ -71,6 +71,7 @@ namespace RenraRix.Tests
             Assert.Equal("ERROR_NotFound", (string)Value("UtilUpdateModule", new { Execute = true, Directory = App.Root, File = "outside.sh" }));
             File.Delete(output);
             App.Send("StartProcess", new { Path = outside, Arguments = "" });
+            App.Send("ShellOpenUrl", new { Path = outside });
             App.Send("StartProcess", new { Path = Path.Combine("TestModule", "module.sh"), Arguments = "started" });
             for (int i = 0; i < 50 && !File.Exists(output); i++)
             {

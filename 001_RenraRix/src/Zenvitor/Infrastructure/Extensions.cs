@@ -82,7 +82,12 @@ namespace Zenvitor.Infrastructure.Extension
         {
             try
             {
-                Process.Start(url);
+                // Only web and mail links go to the shell, never a program or a file.
+                Uri uri;
+                if (Uri.TryCreate(url, UriKind.Absolute, out uri) && (uri.Scheme == Uri.UriSchemeHttp || uri.Scheme == Uri.UriSchemeHttps || uri.Scheme == Uri.UriSchemeMailto))
+                {
+                    Process.Start(url);
+                }
             }
             catch (Exception ex)
             {
