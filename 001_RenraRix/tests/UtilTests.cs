@@ -88,7 +88,7 @@ namespace RenraRix.Tests
         [Fact]
         public void RelativePathsStopAtTheFirstDifferentSegment()
         {
-            Assert.Equal(@"..\..\a\b\c", @"C:\a\b\c".RelativeTo1(@"C:\x\b"));
+            Assert.Equal(@"..\..\a\b\c", @"C:\a\b\c".RelativeTo(@"C:\x\b"));
         }
 
         [Fact]

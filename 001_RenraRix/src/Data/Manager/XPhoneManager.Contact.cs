@@ -90,7 +90,7 @@ namespace RenraRix.Data.Manager
             {
                 var ids = Strings(v["Items"]);
                 var items = ListItems(device, store).Where(i => ids.Length == 0 || ids.Contains(i.ID)).ToArray();
-                string file = Convert.ToString(v["Path"]).GetValidPath1();
+                string file = Convert.ToString(v["Path"]).GetValidPath();
                 Directory.CreateDirectory(Path.GetDirectoryName(file));
                 File.WriteAllText(file, store.Write(items));
                 return file;
@@ -193,7 +193,7 @@ namespace RenraRix.Data.Manager
                     {
                         double ratio = Math.Min(1.0, Math.Min(MaxHeadSize.Width * 1.0 / head.Width, MaxHeadSize.Height * 1.0 / head.Height));
                         var size = new Size((int)Math.Round(head.Width * ratio), (int)Math.Round(head.Height * ratio));
-                        file = ".png".GetTempFilePath1();
+                        file = ".png".GetTempFilePath();
                         using (var scaled = head.ScaleImage(size, ImageLayout.Stretch, InterpolationMode.HighQualityBicubic))
                         {
                             scaled.Save(file, ImageFormat.Png);

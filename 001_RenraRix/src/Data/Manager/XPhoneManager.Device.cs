@@ -349,7 +349,7 @@ namespace RenraRix.Data.Manager
             PostDevice("PhoneBackup", joValue, (device, v) =>
             {
                 string name = Convert.ToString(DeviceInfo(device)["Name"]);
-                string file = Program.AppSettings.BackupDir.GetValidPath1(string.Format("{0} {1:yyyyMMdd-HHmmss}", name, DateTime.Now), XAssociation.BackupExtension);
+                string file = Program.AppSettings.BackupDir.GetValidPath(string.Format("{0} {1:yyyyMMdd-HHmmss}", name, DateTime.Now), XAssociation.BackupExtension);
                 InvokeTransfer(device, "PhoneBackup", v, new JObject { ["Op"] = "Backup", ["File"] = file });
                 var backups = new XBackups();
                 backups.Load();
@@ -421,7 +421,7 @@ namespace RenraRix.Data.Manager
 
         private string ScreenFileName()
         {
-            return Program.AppSettings.ScreenshotDir.GetValidPath1(string.Format("Screenshot {0:yyyyMMdd-HHmmss}", DateTime.Now), ".png");
+            return Program.AppSettings.ScreenshotDir.GetValidPath(string.Format("Screenshot {0:yyyyMMdd-HHmmss}", DateTime.Now), ".png");
         }
 
         private void PostResponsePhoneScreenToClipboard(JToken joValue)

@@ -68,7 +68,7 @@ namespace RenraRix.Data.Manager
             var targets = new string[ids.Length];
             for (int i = 0; i < ids.Length; i++)
             {
-                targets[i] = folder.GetValidPath1(Path.GetFileName(ids[i]), targets.Take(i).ToArray());
+                targets[i] = folder.GetValidPath(Path.GetFileName(ids[i]), targets.Take(i).ToArray());
             }
             InvokeTransfer(device, key, joValue, new JObject { ["Op"] = "Export", ["Category"] = category, ["IDs"] = new JArray(ids), ["Files"] = new JArray(targets) });
             return targets;

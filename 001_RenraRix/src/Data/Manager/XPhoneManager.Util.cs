@@ -78,7 +78,7 @@ namespace RenraRix.Data.Manager
         {
             PostLocal("UtilSaveLogAs", joValue, v =>
             {
-                string file = Convert.ToString(v["Path"]).GetValidPath1();
+                string file = Convert.ToString(v["Path"]).GetValidPath();
                 var logs = new[] { Log.LogFile, Config.CommUtilitiesLogFile, Global.XPhoneLogFile1, Global.XPhoneLogFile2, Global.XPhoneLogFile3, Global.XPhoneLogFile4 }.Where(File.Exists);
                 using (var zip = ZipFile.Open(file, ZipArchiveMode.Create))
                 {
@@ -123,7 +123,7 @@ namespace RenraRix.Data.Manager
             PostLocal("UtilUpdateModule", joValue, v =>
             {
                 string file = Path.Combine(Application.StartupPath, Convert.ToString(v["Directory"]), Convert.ToString(v["File"]));
-                if (!File.Exists(file) || !file.IsInFolder1(Application.StartupPath))
+                if (!File.Exists(file) || !file.IsInFolder(Application.StartupPath))
                 {
                     throw new XPhoneException(XPhoneLib.XPhone_ErrorCode.ERROR_NotFound);
                 }

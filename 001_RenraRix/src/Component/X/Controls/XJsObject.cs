@@ -65,7 +65,7 @@ namespace RenraRix.Component.X.Controls
                         {
                             // Only programs in the program's own folder are started.
                             var path = Path.GetFullPath(Path.Combine(Application.StartupPath, Convert.ToString(jsonParam["Value"]["Path"])));
-                            if (!path.IsInFolder1(Application.StartupPath))
+                            if (!path.IsInFolder(Application.StartupPath))
                             {
                                 break;
                             }

@@ -10,7 +10,7 @@ using LogHelper = Zenvitor.Infrastructure.Utility.Log;
 
 namespace RenraRix.Util.Extension
 {
-    public static class PathExt1
+    public static class PathExt
     {
         public static string ToExplorerParameter(this string str, bool select = false)
         {
@@ -22,7 +22,7 @@ namespace RenraRix.Util.Extension
         /// <summary>
         /// Whether the path, made full, lies inside the folder.
         /// </summary>
-        public static bool IsInFolder1(this string path, string folder)
+        public static bool IsInFolder(this string path, string folder)
         {
             return Path.GetFullPath(path).StartsWith(folder.TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase);
         }
@@ -69,29 +69,29 @@ namespace RenraRix.Util.Extension
                 pidls.ForEach(Marshal.FreeCoTaskMem);
             }
         }
-        public static string GetValidPath1(this string path, string[] existsPaths = null)
+        public static string GetValidPath(this string path, string[] existsPaths = null)
         {
-            path = path.GetValidPathname1();
+            path = path.GetValidPathname();
             // Splits the cleaned path into directory and file name and numbers it like the
             // overload taking a folder and name.
-            return Path.GetDirectoryName(path).GetValidPath1(Path.GetFileName(path), existsPaths);
+            return Path.GetDirectoryName(path).GetValidPath(Path.GetFileName(path), existsPaths);
         }
 
-        public static string GetValidPath1(this string dir, string name, string[] existsPaths = null)
+        public static string GetValidPath(this string dir, string name, string[] existsPaths = null)
         {
-            name = name.GetValidPathname1();
+            name = name.GetValidPathname();
 
             // Extension.GetValidFilename will remove the ext from name or add a unexpected trailing space
-            return dir.GetValidPath1(Path.GetFileNameWithoutExtension(name), Path.GetExtension(name), existsPaths);
+            return dir.GetValidPath(Path.GetFileNameWithoutExtension(name), Path.GetExtension(name), existsPaths);
         }
 
-        public static string GetValidPath1(this string dir, string name, string ext, string[] existsPaths = null)
+        public static string GetValidPath(this string dir, string name, string ext, string[] existsPaths = null)
         {
             try
             {
-                dir = dir.GetValidPathname1();
-                name = name.GetValidPathname1();
-                ext = ext.GetValidPathname1();
+                dir = dir.GetValidPathname();
+                name = name.GetValidPathname();
+                ext = ext.GetValidPathname();
 
                 if (!string.IsNullOrEmpty(ext))
                 {
@@ -132,7 +132,7 @@ namespace RenraRix.Util.Extension
             }
         }
 
-        public static string GetValidPathname1(this string str)
+        public static string GetValidPathname(this string str)
         {
             try
             {
@@ -149,7 +149,7 @@ namespace RenraRix.Util.Extension
                     root = string.Empty;
                 }
 
-                var path = str.RelativeTo1(root, @"\");
+                var path = str.RelativeTo(root, @"\");
                 root = string.IsNullOrEmpty(root) ? string.Empty : root;
                 // Each segment has invalid file-name characters replaced with "_", e.g. "a?b"
                 // becomes "a_b"; separators themselves are kept.
@@ -168,12 +168,12 @@ namespace RenraRix.Util.Extension
             }
         }
 
-        public static string GetTempFilePath1()
+        public static string GetTempFilePath()
         {
-            return GetTempFilePath1(null);
+            return GetTempFilePath(null);
         }
 
-        public static string GetTempFilePath1(this string ext)
+        public static string GetTempFilePath(this string ext)
         {
             string path;
 
@@ -194,7 +194,7 @@ namespace RenraRix.Util.Extension
         /// matched ones are dropped, and each leftover destination segment becomes "..". Example:
         /// "C:\a\b\c" to "C:\a\x" gives "..\b\c".
         /// </summary>
-        public static string RelativeTo1(this string strSrc, string strDest, string separator = @"\")
+        public static string RelativeTo(this string strSrc, string strDest, string separator = @"\")
         {
             if (string.IsNullOrEmpty(strDest))
                 return strSrc ?? string.Empty;
