@@ -90,7 +90,6 @@ namespace RenraRix.Component.X
         {
             string language = XPhoneManager.XLanguage.GetCurrentLanguage();
 
-            string appVersion = Program.AppSettings.VersionCode;
             Feedback report = new Feedback(
                 System.Windows.Forms.Application.ProductName, Program.AppSettings.Version,
                 language, Program.AppSettings.AppType, false);
@@ -115,9 +114,9 @@ namespace RenraRix.Component.X
 
             // Every top-level property is sent as a parameter, including notes and contact. The
             // cast throws if the feedback is not a JSON object.
-            foreach (var jOrder in ((JObject)joFeedback).Properties())
+            foreach (var parameter in ((JObject)joFeedback).Properties())
             {
-                report.AddParameters(jOrder.Name, jOrder.Value.ToString());
+                report.AddParameters(parameter.Name, parameter.Value.ToString());
             }
 
             report.FeedbackType = Zenvitor.CommUtilities.enumFeedbackType.Suggestion;

@@ -264,7 +264,7 @@ namespace RenraRix.Data.Manager
         private void PostAddDevice(IXPhoneDevice device)
         {
             device.RegisterCallback(_xPhoneAutoNotify, _xPhoneProgressNotifier, _xPhoneInfoNotifier);
-            _disconnetDeviceDict.Remove(device.DeviceID);
+            _disconnectedDeviceDict.Remove(device.DeviceID);
             _deviceDict[device.DeviceID] = device;
             XJavaScript.CallWebkit("ResponseAddDevice", new { ID = device.DeviceID, Value = DeviceInfo(device) });
         }
@@ -272,7 +272,7 @@ namespace RenraRix.Data.Manager
         private void SendDeleteDevice(IXPhoneDevice device)
         {
             _deviceDict.Remove(device.DeviceID);
-            _disconnetDeviceDict[device.DeviceID] = DateTime.Now;
+            _disconnectedDeviceDict[device.DeviceID] = DateTime.Now;
             XJavaScript.CallWebkit("ResponseDeleteDevice", new { ID = device.DeviceID });
         }
         #endregion

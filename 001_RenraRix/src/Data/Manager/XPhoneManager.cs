@@ -46,7 +46,7 @@ namespace RenraRix.Data.Manager
         /// </summary>
         private readonly Hashtable _deviceDict = Hashtable.Synchronized(new Hashtable());
         private readonly Hashtable _devicePPTDict = Hashtable.Synchronized(new Hashtable());
-        private readonly Hashtable _disconnetDeviceDict = Hashtable.Synchronized(new Hashtable());
+        private readonly Hashtable _disconnectedDeviceDict = Hashtable.Synchronized(new Hashtable());
         private Hashtable XPhoneProgressNotifierParaDict { get { return ((XPhoneNotifierProgress)_xPhoneProgressNotifier).ParaDict; } }
         private Hashtable XPhoneInfoNotifierParaDict { get { return ((XPhoneNotifierInfo)_xPhoneInfoNotifier).ParaDict; } }
         private Hashtable MessageSendParaDict { get { return ((XPhoneNotifyAuto)_xPhoneAutoNotify).ParaDict; } }
@@ -217,7 +217,7 @@ namespace RenraRix.Data.Manager
 
         public static string GetStringParameter()
         {
-            return (Convert.ToString(GetIntParameter()));
+            return Convert.ToString(GetIntParameter());
         }
         #endregion
 

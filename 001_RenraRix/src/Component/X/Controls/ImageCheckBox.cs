@@ -83,12 +83,12 @@ namespace RenraRix.Component.X.Controls
             // see the new look already drawn.
             set
             {
-                var flag = false;
+                var changed = false;
                 if (_checked != value)
                     OnCheckedChanging();
 
                 if (_checked != value)
-                    flag = true;
+                    changed = true;
 
                 _checked = value;
 
@@ -97,7 +97,7 @@ namespace RenraRix.Component.X.Controls
                 if (IsHandleCreated && !Disposing && !IsDisposed)
                     Refresh();
 
-                if (flag)
+                if (changed)
                     OnCheckedChanged();
             }
         }
