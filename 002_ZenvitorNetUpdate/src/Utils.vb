@@ -3,7 +3,7 @@ Imports System.Text
 Imports System.Web
 
 ''' <summary>
-''' Helpers shared by the update dialogs and by LorviVio (there under the name tools).
+''' Helpers shared by the update dialogs and by LorviVio.
 ''' </summary>
 Public Class Utils
 

@@ -316,11 +316,11 @@ Public Class CommProduct
                     ' AffiliateName "abc" and versionNumber "1.2" give
                     ' ".../store/order-video-download-capture.html?abc&v=1.2".
                     link = link & String.Format("?{0}&v={1}", AffiliateName, versionNumber)
-                    ' The whole inner link, query included, goes through tools.UrlEncode before it
+                    ' The whole inner link, query included, goes through Utils.UrlEncode before it
                     ' is placed in PATH. That keeps its "?" and "&" from splitting the outer
                     ' query. AffiliateID and AffiliateName go into the outer query as passed, so
                     ' callers must give values with no "&", "#" or spaces.
-                    link = String.Format("https://secure.avangate.com/affiliate.php?ACCOUNT=YOUR_ACCOUNT_ID&AFFILIATE={0}&PATH={1}&AFFSRC={2}", AffiliateID, tools.UrlEncode(link), AffiliateName)
+                    link = String.Format("https://secure.avangate.com/affiliate.php?ACCOUNT=YOUR_ACCOUNT_ID&AFFILIATE={0}&PATH={1}&AFFSRC={2}", AffiliateID, Utils.UrlEncode(link), AffiliateName)
                 End If
             Catch ex As Exception
 

@@ -59,8 +59,8 @@ Public Class ZenvitorReport
 
 	'report kernel
 	Public Sub New(ByVal productName As String, ByVal productVersion As String)
-		product = tools.Base64.Encoder(productName)
-		version = tools.Base64.Encoder(productVersion)
+		product = Utils.Base64.Encoder(productName)
+		version = Utils.Base64.Encoder(productVersion)
 		arry_download_error_url = New ArrayList
 		arry_download_success_url = New ArrayList
 		' The session length runs from construction to the StartReport call.
@@ -82,7 +82,7 @@ Public Class ZenvitorReport
 
 		End Try
 
-		Return tools.Base64.Encoder(os_version)
+		Return Utils.Base64.Encoder(os_version)
 	End Function
 
 
@@ -91,7 +91,7 @@ Public Class ZenvitorReport
 
 			' affID stays empty unless given, but its slot is still sent as the last field.
 			If affiliateID <> "" Then
-				affID = tools.Base64.Encoder(affiliateID)
+				affID = Utils.Base64.Encoder(affiliateID)
 			End If
 
 
@@ -103,7 +103,7 @@ Public Class ZenvitorReport
 				userEmail = ""
 			End If
 
-			email = tools.Base64.Encoder(userEmail)
+			email = Utils.Base64.Encoder(userEmail)
 			end_time = Now()
 			Dim diff As TimeSpan = end_time - start_time
 			' TotalSeconds is a Double, and VB rounds it when it is stored in a Long. For example,
@@ -112,13 +112,13 @@ Public Class ZenvitorReport
 
 
 			os = getOs()
-			language = tools.Base64.Encoder(Threading.Thread.CurrentThread.CurrentCulture.Name & "#" & System.Globalization.CultureInfo.InstalledUICulture.Name)
-			dotnet = tools.Base64.Encoder(GetDotnet())
-			hash = tools.Base64.Encoder(getUID())
-			download_error_urls = tools.Base64.Encoder(get_error_urls())
-			download_success_urls = tools.Base64.Encoder(get_success_urls())
-			convert_error_count_base64 = tools.Base64.Encoder(convert_error_count)
-			convert_success_count_base64 = tools.Base64.Encoder(convert_success_count)
+			language = Utils.Base64.Encoder(Threading.Thread.CurrentThread.CurrentCulture.Name & "#" & System.Globalization.CultureInfo.InstalledUICulture.Name)
+			dotnet = Utils.Base64.Encoder(GetDotnet())
+			hash = Utils.Base64.Encoder(getUID())
+			download_error_urls = Utils.Base64.Encoder(get_error_urls())
+			download_success_urls = Utils.Base64.Encoder(get_success_urls())
+			convert_error_count_base64 = Utils.Base64.Encoder(convert_error_count)
+			convert_success_count_base64 = Utils.Base64.Encoder(convert_success_count)
 			Dim str_start_time As String = start_time.ToString("yyyy-MM-dd HH:mm:ss")
 
 			Dim str_end_time As String = end_time.ToString("yyyy-MM-dd HH:mm:ss")
@@ -126,9 +126,9 @@ Public Class ZenvitorReport
 			' The fields are positional and joined with "&". Keep this order, and keep empty
 			' fields in their slots.
 			postData = product & "&" & version & "&" & os & "&" & dotnet & "&" & language & "&" & email & "&" & hash _
-				& "&" & download_success_urls & "&" & download_error_urls & "&" & convert_error_count_base64 & "&" & convert_success_count_base64 & "&" & tools.Base64.Encoder(str_start_time) & "&" & tools.Base64.Encoder(str_end_time) & "&" & tools.Base64.Encoder(elapse_seconds) & "&" & affID
+				& "&" & download_success_urls & "&" & download_error_urls & "&" & convert_error_count_base64 & "&" & convert_success_count_base64 & "&" & Utils.Base64.Encoder(str_start_time) & "&" & Utils.Base64.Encoder(str_end_time) & "&" & Utils.Base64.Encoder(elapse_seconds) & "&" & affID
 			' The joined payload is encoded twice before the "content=" prefix is added.
-			postData = "content=" + tools.Base64.Encoder(tools.Base64.Encoder(postData))
+			postData = "content=" + Utils.Base64.Encoder(Utils.Base64.Encoder(postData))
 
 
 			Dim wb_channel As Net.HttpWebRequest = DirectCast(Net.WebRequest.Create(url), Net.HttpWebRequest)
@@ -188,7 +188,7 @@ Public Class ZenvitorReport
 		If arry_download_error_url IsNot Nothing Then
 			For Each obj As Object In arry_download_error_url
 				Dim url As String = obj
-				str = str + tools.Base64.Encoder(url) & "&"
+				str = str + Utils.Base64.Encoder(url) & "&"
 			Next
 			If str <> "" Then
 				' This removes the trailing separator. For example, two URLs give "a&b".
@@ -203,7 +203,7 @@ Public Class ZenvitorReport
 		If arry_download_success_url IsNot Nothing Then
 			For Each obj As Object In arry_download_success_url
 				Dim url As String = obj
-				str = str + tools.Base64.Encoder(url) & "&"
+				str = str + Utils.Base64.Encoder(url) & "&"
 			Next
 			If str <> "" Then
 				str = str.Trim("&")
@@ -279,7 +279,7 @@ Public Class ZenvitorReport
 				tmpString1 = tmpString1 + CStr(Asc(tmpString.Substring(i, 1)))
 			Next
 			Dim final_until As String
-			final_until = tools.Enc(WinDiskSerial + tmpString1, 32)
+			final_until = Utils.Enc(WinDiskSerial + tmpString1, 32)
 
 			tmpString1 = ""
 			For i = 0 To final_until.Length - 1

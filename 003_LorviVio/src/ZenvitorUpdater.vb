@@ -1,7 +1,6 @@
 Imports System.IO
 Imports System.Xml
 Imports System.Text
-Imports AutoUpdaterDotNET
 
 ''' <summary>
 ''' the latest Auto Updater
@@ -74,9 +73,9 @@ Public Class ZenvitorUpdater
             _langLatestVerion = LangLatestVerion
             IsRegistered = Registered
 
-            AddHandler AutoUpdater.CheckForUpdateEvent, AddressOf AutoUpdater_CheckForUpdateEvent
-            AutoUpdater.Icon = _appLogo
-            AutoUpdater.AppCastURL = UpdateUrl
+            AddHandler Updater.CheckForUpdateEvent, AddressOf Updater_CheckForUpdateEvent
+            Updater.Icon = _appLogo
+            Updater.AppCastURL = UpdateUrl
 
             With _pushContentWebbrowser
                 .Visible = False
@@ -272,7 +271,7 @@ Public Class ZenvitorUpdater
                         ' Only absolute http/https links open externally. Other schemes are
                         ' cancelled and dropped.
                         If IsWebUrl(e.Url.ToString()) Then
-                            tools.Open(e.Url.ToString())
+                            Utils.Open(e.Url.ToString())
                         End If
                 End Select
 
@@ -309,7 +308,7 @@ Public Class ZenvitorUpdater
                                     If isAutoOpen Then
                                         Dim href As String = link.GetAttribute("href")
                                         If IsWebUrl(href) Then
-                                            tools.Open(href)
+                                            Utils.Open(href)
                                             ' Written for each opened link, so the 7-day gap
                                             ' counts from the last link opened.
                                             save_close_openurl_info()
@@ -447,7 +446,7 @@ Public Class ZenvitorUpdater
             ' http/https.
             If url <> "about:blank" AndAlso url <> sender.Document.Url.ToString Then
                 If IsWebUrl(e.Url.ToString()) Then
-                    tools.Open(e.Url.ToString())
+                    Utils.Open(e.Url.ToString())
                 End If
                 e.Cancel = True
             End If
@@ -472,11 +471,11 @@ Public Class ZenvitorUpdater
         Try
             ' Replaced even when a check is already running.
             _delegateControl = delegateControl
-            AutoUpdater.OwnerWindow = delegateControl
+            Updater.OwnerWindow = delegateControl
 
-            If Not AutoUpdater.IsChecking Then
-                AutoUpdater.IsAutoCheck = isAutoCheck
-                AutoUpdater.Start(ignorRemindLater)
+            If Not Updater.IsChecking Then
+                Updater.IsAutoCheck = isAutoCheck
+                Updater.Start(ignorRemindLater)
             End If
         Catch ex As Exception
         End Try
@@ -486,7 +485,7 @@ Public Class ZenvitorUpdater
     ''' auto updater check update event
     ''' </summary>
     ''' <param name="args">check result</param>
-    Private Shared Sub AutoUpdater_CheckForUpdateEvent(ByVal args As UpdateInfoEventArgs)
+    Private Shared Sub Updater_CheckForUpdateEvent(ByVal args As UpdateInfo)
         Try
             If args IsNot Nothing Then
                 ' Raised on the thread delivering this callback, not marshalled through
@@ -540,7 +539,7 @@ Public Class ZenvitorUpdater
                 End If
 
                 ' The "latest version" message appears only for manual checks.
-                If (Not AutoUpdater.IsAutoCheck AndAlso Not args.IsUpdateAvailable) Then
+                If (Not Updater.IsAutoCheck AndAlso Not args.IsUpdateAvailable) Then
                     _delegateControl.Invoke(Sub()
                                                 MsgBox(_langLatestVerion, MsgBoxStyle.Information, _appName)
                                             End Sub)
@@ -551,7 +550,7 @@ Public Class ZenvitorUpdater
 
             ' Nothing in args means the check failed. The error is shown only for manual
             ' checks.
-            If (Not AutoUpdater.IsAutoCheck) Then
+            If (Not Updater.IsAutoCheck) Then
                 _delegateControl.Invoke(Sub()
                                             MsgBox("There is a problem reaching update server please check your internet connection and try again later.", MsgBoxStyle.Critical, _appName)
                                         End Sub)
@@ -576,7 +575,7 @@ Public Class ZenvitorUpdater
                     ' Stops DTDs and external entities in the cache from being resolved.
                     xmlDoc.XmlResolver = Nothing
 
-                    xmlDoc.Load(tools.GetStreamFromString(pushXmlContent))
+                    xmlDoc.Load(Utils.GetStreamFromString(pushXmlContent))
 
                     ' A missing root makes rootNode Nothing. The exception is caught and
                     ' nothing is shown.

@@ -1,5 +1,4 @@
 Imports System.Web
-Imports AutoUpdaterDotNET
 
 Public Class CommShare
     ''' <summary>
@@ -128,7 +127,7 @@ Public Class CommShare
                 End If
 
                 AddHandler openUrlMenuItem.Click, Sub(s, e)
-                                                      tools.Open(DirectCast(openUrlMenuItem.Tag, ShareToInfo).URL)
+                                                      Utils.Open(DirectCast(openUrlMenuItem.Tag, ShareToInfo).URL)
                                                   End Sub
 
                 If shareButtonMenuItem IsNot Nothing Then
@@ -147,8 +146,8 @@ Public Class CommShare
     End Sub
 
     Public Shared Function getShare(appText As String, appUrl As String) As ShareToInfo()
-        appUrl = tools.UrlEncode(appUrl)
-        appText = tools.UrlEncode(appText)
+        appUrl = Utils.UrlEncode(appUrl)
+        appText = Utils.UrlEncode(appText)
 
         Dim maxIndex As Integer = 0
         maxIndex = 9
@@ -163,61 +162,61 @@ Public Class CommShare
 
         With ShareToInfos(0)
             .Name = "Facebook"
-            .Image = tools.ZoomImage(My.Resources.facebook, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.facebook, ImageSize)
             .URL = String.Format("http://www.facebook.com/sharer/sharer.php?u={0}", appUrl)
         End With
 
         With ShareToInfos(1)
             .Name = "Twitter"
-            .Image = tools.ZoomImage(My.Resources.twitter, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.twitter, ImageSize)
             .URL = String.Format("https://twitter.com/intent/tweet?url={0}&text={1}", appUrl, appText)
         End With
 
         With ShareToInfos(2)
             .Name = "Google+"
-            .Image = tools.ZoomImage(My.Resources.google, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.google, ImageSize)
             .URL = String.Format("https://plusone.google.com/_/+1/confirm?hl=en-US&url={0}", appUrl)
         End With
 
         With ShareToInfos(3)
             .Name = "Tumblr"
-            .Image = tools.ZoomImage(My.Resources.tumblr, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.tumblr, ImageSize)
             .URL = String.Format("http://www.tumblr.com/share?v=3&u={0}", appUrl)
         End With
 
         With ShareToInfos(4)
             .Name = "Myspace"
-            .Image = tools.ZoomImage(My.Resources.myspace, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.myspace, ImageSize)
             .URL = String.Format("http://www.myspace.com/Modules/PostTo/Pages/?t={1}&u={0}", appUrl, appText)
         End With
 
         With ShareToInfos(5)
             .Name = "StumbleUpon"
-            .Image = tools.ZoomImage(My.Resources.stumbleupon, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.stumbleupon, ImageSize)
             .URL = String.Format("http://www.stumbleupon.com/badge/?url={0}", appUrl, appText)
         End With
 
         With ShareToInfos(6)
             .Name = "LinkedIn"
-            .Image = tools.ZoomImage(My.Resources.linkedin, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.linkedin, ImageSize)
             .URL = String.Format("http://www.linkedin.com/shareArticle?mini=true&url={0}&title={1}", appUrl, appText)
         End With
 
         With ShareToInfos(7)
             .Name = "Pinterest"
-            .Image = tools.ZoomImage(My.Resources.pinterest, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.pinterest, ImageSize)
             .URL = String.Format("http://pinterest.com/pin/create/button/?url={0}", appUrl)
         End With
 
         With ShareToInfos(8)
             .Name = "Digg"
-            .Image = tools.ZoomImage(My.Resources.digg, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.digg, ImageSize)
             .URL = String.Format("http://digg.com/submit?phase=2&url={0}&title={1}", appUrl, appText)
         End With
 
         With ShareToInfos(9)
             .Name = "Bebo"
-            .Image = tools.ZoomImage(My.Resources.bebo, ImageSize)
+            .Image = Utils.ZoomImage(My.Resources.bebo, ImageSize)
             .URL = String.Format("http://www.bebo.com/c/share?Url={0}&Title={1}", appUrl, appText)
         End With
 
