@@ -241,7 +241,7 @@ Public Class ZenvitorReport
 
 	End Function
 
-	Private Class LIBWARP
+	Private Class LibWrap
 		<DllImport("Kernel32.dll", EntryPoint:="GetVolumeInformation")>
 		Friend Shared Function GetVolumeInformation(ByVal strRoot As String, ByVal strVolumeName As Text.StringBuilder, ByVal nSizeName As Integer, ByRef serial As Integer, ByRef maxComponentLength As Integer, ByRef nFSOptions As Integer, ByVal strFileSystemName As Text.StringBuilder, ByVal nFSNameSize As Integer) As Boolean
 		End Function
@@ -264,31 +264,31 @@ Public Class ZenvitorReport
 			Dim volNmSzChars As Integer = volNameSB.Capacity
 			Dim zero As Integer = 0
 			Dim DiskSerialNumber As Integer = 0
-			LIBWARP.GetVolumeInformation(system_root, volNameSB, volNmSzChars, DiskSerialNumber, zero, zero, fsNmSB, volNmSzChars)
-			Dim tmpString As String
+			LibWrap.GetVolumeInformation(system_root, volNameSB, volNmSzChars, DiskSerialNumber, zero, zero, fsNmSB, volNmSzChars)
+			Dim serialHex As String
 			' Hex of a negative Integer is its two's-complement form, for example -1 gives
 			' "ffffffff".
-			tmpString = Convert.ToString(DiskSerialNumber, 16)
-			Dim tmpString1 As String
+			serialHex = Convert.ToString(DiskSerialNumber, 16)
+			Dim charCodes As String
 			Dim i As Integer
-			tmpString1 = ""
+			charCodes = ""
 
 			' Each hex character is replaced by the decimal code of that character. For example,
 			' "1a" becomes "4997".
-			For i = 0 To tmpString.Length - 1
-				tmpString1 = tmpString1 + CStr(Asc(tmpString.Substring(i, 1)))
+			For i = 0 To serialHex.Length - 1
+				charCodes = charCodes + CStr(Asc(serialHex.Substring(i, 1)))
 			Next
-			Dim final_until As String
-			final_until = Utils.Enc(WinDiskSerial + tmpString1, 32)
+			Dim serialHash As String
+			serialHash = Utils.Enc(WinDiskSerial + charCodes, 32)
 
-			tmpString1 = ""
-			For i = 0 To final_until.Length - 1
-				tmpString1 = tmpString1 + CStr(Asc(final_until.Substring(i, 1)))
+			charCodes = ""
+			For i = 0 To serialHash.Length - 1
+				charCodes = charCodes + CStr(Asc(serialHash.Substring(i, 1)))
 			Next
 
 			' Fewer than 20 characters makes Substring throw, and the catch then returns the fixed
 			' fallback id.
-			Dim uid As String = tmpString1.Substring(0, 20)
+			Dim uid As String = charCodes.Substring(0, 20)
 
 			If uid = "" Then
 				uid = "88888888888888888888"

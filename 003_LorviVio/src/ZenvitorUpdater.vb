@@ -87,7 +87,7 @@ Public Class ZenvitorUpdater
             End With
 
             ' Shows the cached push content at once, before any server check has run.
-            ChangePushMutiLangContent()
+            ChangePushMultiLangContent()
         Catch ex As Exception
         End Try
 
@@ -102,7 +102,7 @@ Public Class ZenvitorUpdater
             ' file.
             If _currentLanguage <> value Then
                 _currentLanguage = value
-                ChangePushMutiLangContent()
+                ChangePushMultiLangContent()
             End If
         End Set
     End Property
@@ -516,7 +516,7 @@ Public Class ZenvitorUpdater
 
                                                           ' Cache format: root pushHtml with a height
                                                           ' attribute and one child per language code holding
-                                                          ' HTML in CDATA. ChangePushMutiLangContent reads it.
+                                                          ' HTML in CDATA. ChangePushMultiLangContent reads it.
                                                           ' Keys must be valid XML names and values must not
                                                           ' contain "]]>", or the cache will not load.
                                                           builder.Append(String.Format("<?xml version=""1.0"" encoding=""utf-8""?><pushHtml height=""{0}"">", args.PushContentHeight))
@@ -562,7 +562,7 @@ Public Class ZenvitorUpdater
     ''' <summary>
     ''' change the push webbrowser content
     ''' </summary>
-    Private Shared Sub ChangePushMutiLangContent()
+    Private Shared Sub ChangePushMultiLangContent()
         Try
             ' A missing or empty cache leaves the browser untouched.
             If _pushContentWebbrowser IsNot Nothing AndAlso File.Exists(_filePushAds) Then

@@ -149,8 +149,7 @@ Public Class CommShare
         appUrl = Utils.UrlEncode(appUrl)
         appText = Utils.UrlEncode(appText)
 
-        Dim maxIndex As Integer = 0
-        maxIndex = 9
+        Dim maxIndex As Integer = 9
 
         Dim ImageSize As New System.Drawing.Size(24, 24)
         Dim ShareToInfos() As ShareToInfo
