@@ -22,21 +22,21 @@ Partial Public Class frmMessagebox
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.PictureBox1 = New System.Windows.Forms.PictureBox()
+        Me.pictureBoxIcon = New System.Windows.Forms.PictureBox()
         Me.lblContent = New System.Windows.Forms.Label()
         Me.btnOK = New System.Windows.Forms.Button()
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.pictureBoxIcon, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
         '
-        'PictureBox1
+        'pictureBoxIcon
         '
-        Me.PictureBox1.Image = Global.Zenvitor.Net.Update.My.Resources.Resources.latest
-        Me.PictureBox1.Location = New System.Drawing.Point(25, 30)
-        Me.PictureBox1.Name = "PictureBox1"
-        Me.PictureBox1.Size = New System.Drawing.Size(64, 64)
-        Me.PictureBox1.SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize
-        Me.PictureBox1.TabIndex = 0
-        Me.PictureBox1.TabStop = False
+        Me.pictureBoxIcon.Image = Global.Zenvitor.Net.Update.My.Resources.Resources.latest
+        Me.pictureBoxIcon.Location = New System.Drawing.Point(25, 30)
+        Me.pictureBoxIcon.Name = "pictureBoxIcon"
+        Me.pictureBoxIcon.Size = New System.Drawing.Size(64, 64)
+        Me.pictureBoxIcon.SizeMode = System.Windows.Forms.PictureBoxSizeMode.AutoSize
+        Me.pictureBoxIcon.TabIndex = 0
+        Me.pictureBoxIcon.TabStop = False
         '
         'lblContent
         '
@@ -70,19 +70,19 @@ Partial Public Class frmMessagebox
         Me.ClientSize = New System.Drawing.Size(592, 168)
         Me.Controls.Add(Me.btnOK)
         Me.Controls.Add(Me.lblContent)
-        Me.Controls.Add(Me.PictureBox1)
+        Me.Controls.Add(Me.pictureBoxIcon)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmMessagebox"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
         Me.Text = "Software Update"
-        CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.pictureBoxIcon, System.ComponentModel.ISupportInitialize).EndInit()
         Me.ResumeLayout(False)
         Me.PerformLayout()
 
     End Sub
-    Friend WithEvents PictureBox1 As System.Windows.Forms.PictureBox
+    Friend WithEvents pictureBoxIcon As System.Windows.Forms.PictureBox
     Friend WithEvents lblContent As System.Windows.Forms.Label
     Private WithEvents btnOK As System.Windows.Forms.Button
 End Class

@@ -54,9 +54,8 @@ Public Class frmMessagebox
         Using brush As New SolidBrush(Color.FromArgb(128, 233, 233, 233))
             g.FillRectangle(brush, 0, btop, Me.Width, Me.Height - btop)
         End Using
-        Dim clr As Color = Color.FromArgb(221, 221, 221)
-        Using pl As New Pen(clr)
-            g.DrawLine(pl, 0, btop - 1, Me.Width, btop - 1)
+        Using linePen As New Pen(Color.FromArgb(221, 221, 221))
+            g.DrawLine(linePen, 0, btop - 1, Me.Width, btop - 1)
         End Using
         g.DrawLine(System.Drawing.Pens.White, 0, btop, Me.Width, btop)
     End Sub
