@@ -720,7 +720,7 @@ namespace RenraRix.Data.Manager
                 {
                     IXPhoneDevice device = (IXPhoneDevice)_deviceDict[deviceId];
                     XPhone_ErrorCode callresult = XPhone_ErrorCode.NoERROR_process;
-                    if (callresult == 0)
+                    if (callresult == XPhone_ErrorCode.NoERROR_process)
                     {
                         args.Result = new { ID = deviceId, Value = new JObject() };
                     }

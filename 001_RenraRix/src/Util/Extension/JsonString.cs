@@ -92,7 +92,7 @@ namespace RenraRix.Util.Extension
 
                                     // Write-only properties are never read here, so they are not
                                     // skipped by this check.
-                                    if ((((PropertyInfo) member)).CanRead && Equals(attribute.Value, ((PropertyInfo) member).FastGetValue(obj)))
+                                    if (((PropertyInfo) member).CanRead && Equals(attribute.Value, ((PropertyInfo) member).FastGetValue(obj)))
                                     {
                                         return false;
                                     }

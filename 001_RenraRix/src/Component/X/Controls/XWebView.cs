@@ -29,7 +29,7 @@ namespace RenraRix.Component.X.Controls
             get { return GetBrowserHandle(); }
         }
 
-        public double ZoomLevel
+        public new double ZoomLevel
         {
             get
             {
